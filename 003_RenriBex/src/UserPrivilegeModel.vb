@@ -1,0 +1,6 @@
+''' <summary>
+''' Declares no members, so its instances carry no state.
+''' </summary>
+Public Class UserPrivilegeModel
+
+End Class
