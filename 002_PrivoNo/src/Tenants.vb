@@ -178,7 +178,7 @@ Public Class Tenants
         ' FromDate and ToDate are both ChargeDate, so only charges dated that single day come
         ' back. The property, unit and charge type info flags fill chg.Property, chg.Unit and
         ' chg.ChargeType, which the join reads.
-        Dim Charges1Response As PFDataResponse(Of RenriBex.Charge) = c.GetCharges(RestURL, APIToken, New RenriBex.Charge.ChargeFilterParameters With {.ChargeTypeIDs = New List(Of Integer) From {ChargeTypeID}, .IncludePropertyInfo = True, .IncludeChargeTypeInfo = True, .IncludeUnitInfo = True, .AccountType = RentManagerAPIHelper.EntityType.Tenant, .FromDate = ChargeDate, .ToDate = ChargeDate})
+        Dim Charges1Response As PFDataResponse(Of RenriBex.Charge) = c.GetCharges(RestURL, APIToken, New RenriBex.Charge.ChargeFilterParameters With {.ChargeTypeIDs = New List(Of Integer) From {ChargeTypeID}, .IncludePropertyInfo = True, .IncludeChargeTypeInfo = True, .IncludeUnitInfo = True, .AccountType = RentManagerAPIHelper.EntityType.EntityTypeTenant, .FromDate = ChargeDate, .ToDate = ChargeDate})
         ' If either list is empty, the join returns an empty list rather than failing.
         Dim Tenant1ResultList As List(Of RenriBex.Tenants) = Tenants1Response.ValueListOrEmpty
         Dim Charges1ResultList As List(Of RenriBex.Charge) = Charges1Response.ValueListOrEmpty
@@ -190,6 +190,83 @@ Public Class Tenants
         Return CombinedList
 
     End Function
+    ''' <summary>
+    ''' Current tenants with a balance who can be charged late fees, one row per tenant and leased
+    ''' unit, with their rent charges, rent credits and payments in the date range. Only rows whose
+    ''' RentBalance is above the threshold are returned; the list is empty, never Nothing.
+    ''' </summary>
+    Public Function GetTenantsToChargeLateFees(ByVal RestURL As String, ByVal APIToken As String, ByVal RentChargeTypeID As Integer, ByVal StartDate As Date, ByVal EndDate As Date, ByVal RentBalanceThreshold As Decimal) As List(Of TenantDisplayModelForLateFees)
+        Dim TenantsList As List(Of TenantModelForLateFees) = GetCurrentTenantsWithBalanceAndCanChargeLateFees(RestURL, APIToken).ValueListOrEmpty
+        If TenantsList.Count = 0 Then Return New List(Of TenantDisplayModelForLateFees)
+        Dim TenantIDs As List(Of Tenants) = TenantsList.Select(Function(x) New Tenants With {.TenantID = x.TenantID}).ToList()
+        Dim Charges = New Charge().GetChargesForLateFees(RestURL, APIToken, TenantIDs, RentChargeTypeID, StartDate, EndDate).ValueListOrEmpty
+        Dim Credits = New Credit().GetCreditsForLateFees(RestURL, APIToken, TenantIDs, RentChargeTypeID, StartDate, EndDate).ValueListOrEmpty
+        Dim Payments = New Payment().GetPaymentsForLateFees(RestURL, APIToken, TenantIDs, StartDate, EndDate).ValueListOrEmpty
+        Dim ReturnList As New List(Of TenantDisplayModelForLateFees)
+        For Each tn In TenantsList
+            Dim RentCharges As Decimal = Charges.Where(Function(x) x.AccountID = tn.TenantID).Sum(Function(x) x.Amount)
+            Dim RentCredits As Decimal = Credits.Where(Function(x) x.AccountID = tn.TenantID).Sum(Function(x) x.Amount)
+            Dim TenantPayments As Decimal = Payments.Where(Function(x) x.AccountID = tn.TenantID).Sum(Function(x) x.Amount)
+            ' A credit left from before the range lowers the rent still owed; a prior debt does not count.
+            Dim PriorCreditBalance As Decimal = Math.Min(0D, tn.Balance - RentCharges + RentCredits + TenantPayments)
+            Dim RentBalance As Decimal = RentCharges - RentCredits - TenantPayments + PriorCreditBalance
+            If RentBalance <= RentBalanceThreshold Then Continue For
+            For Each ls In If(tn.Leases, New List(Of RenriBex.Leases)).GroupBy(Function(x) x.UnitID).Select(Function(g) g.First())
+                ReturnList.Add(New TenantDisplayModelForLateFees With {.TenantID = tn.TenantID, .TenantDisplayID = tn.TenantDisplayID, .FirstName = tn.FirstName, .LastName = tn.LastName, .FullName = tn.LastName & If(String.IsNullOrEmpty(tn.FirstName), String.Empty, ", " & tn.FirstName), .UnitID = ls.UnitID, .UnitName = ls.Unit?.Name, .PropertyID = If(ls.Unit?.PropertyID, 0), .ShortName = ls.Unit?.Property?.ShortName, .TotalBalance = tn.Balance, .PriorCreditBalance = PriorCreditBalance, .RentCharges = RentCharges, .RentCredits = RentCredits, .Payments = TenantPayments, .RentBalance = RentBalance})
+            Next
+        Next
+        Return ReturnList.OrderBy(Function(x) x.ShortName).ThenBy(Function(x) x.UnitName).ThenBy(Function(x) x.FullName).ToList()
+    End Function
+
+    ''' <summary>
+    ''' As above, keeping only the tenants whose value of the user-defined field equals UserDefinedValue
+    ''' (a tenant without a value has "").
+    ''' </summary>
+    Public Function GetTenantsToChargeLateFees(ByVal RestURL As String, ByVal APIToken As String, ByVal RentChargeTypeID As Integer, ByVal StartDate As Date, ByVal EndDate As Date, ByVal RentBalanceThreshold As Decimal, ByVal UserDefinedFieldID As Integer, ByVal UserDefinedValue As String) As List(Of TenantDisplayModelForLateFees)
+        Dim ReturnList = GetTenantsToChargeLateFees(RestURL, APIToken, RentChargeTypeID, StartDate, EndDate, RentBalanceThreshold)
+        Dim Values = GetTenantUserDefinedValues(RestURL, APIToken, UserDefinedFieldID, ReturnList.Count)
+        For Each x In ReturnList
+            x.UserDefinedFieldID = UserDefinedFieldID
+            x.UserDefinedValue = If(Values.ContainsKey(x.TenantID), Values(x.TenantID), String.Empty)
+        Next
+        Return ReturnList.Where(Function(x) String.Equals(x.UserDefinedValue, If(UserDefinedValue, String.Empty).Trim(), StringComparison.OrdinalIgnoreCase)).ToList()
+    End Function
+
+    ''' <summary>
+    ''' The current recurring charges of a charge type, joined by tenant and unit to the charges of that
+    ''' type posted on PriorRentDate (ChargeAmount); the list is empty, never Nothing.
+    ''' </summary>
+    Public Function GetTenantsToResetRecurringCharges(ByVal RestURL As String, ByVal APIToken As String, ByVal ChargeTypeID As Integer, ByVal PriorRentDate As Date) As List(Of TenantDisplayModelForRecurringCharges)
+        Dim RecurringCharges = GetCurrentTenantRecurringChargesForChargeType(RestURL, APIToken, ChargeTypeID).ValueListOrEmpty
+        If RecurringCharges.Count = 0 Then Return New List(Of TenantDisplayModelForRecurringCharges)
+        Dim PriorCharges = New Charge().GetChargesForResetRecurringCharges(RestURL, APIToken, ChargeTypeID, PriorRentDate).ValueListOrEmpty
+        Dim CombinedList = From rc In RecurringCharges
+                           Join chg In PriorCharges.GroupBy(Function(x) New With {Key x.AccountID, Key x.UnitID}) On rc.TenantID Equals chg.Key.AccountID And rc.UnitID Equals chg.Key.UnitID
+                           Select New TenantDisplayModelForRecurringCharges With {.RecurringChargeID = rc.RecurringChargeID, .PropertyID = If(rc.Unit?.Property?.PropertyID, 0), .ShortName = rc.Unit?.Property?.ShortName, .UnitID = rc.UnitID, .UnitName = rc.Unit?.Name, .TenantID = rc.TenantID, .TenantDisplayID = If(rc.Tenant?.TenantDisplayID, 0), .FirstName = rc.Tenant?.FirstName, .LastName = rc.Tenant?.LastName, .FullName = rc.Tenant?.LastName & If(String.IsNullOrEmpty(rc.Tenant?.FirstName), String.Empty, ", " & rc.Tenant.FirstName), .ChargeTypeID = rc.ChargeTypeID, .ChargeTypeName = rc.ChargeType?.Name, .TransactionDate = PriorRentDate.Date, .ChargeAmount = chg.Sum(Function(x) x.Amount), .RecurringChargeAmount = rc.Amount, .FromDate = rc.FromDate, .ToDate = rc.ToDate, .Frequency = rc.Frequency, .Comment = rc.Comment}
+        Return CombinedList.OrderBy(Function(x) x.ShortName).ThenBy(Function(x) x.UnitName).ThenBy(Function(x) x.FullName).ToList()
+    End Function
+
+    ''' <summary>
+    ''' As above, keeping only the tenants whose value of the user-defined field equals UserDefinedValue.
+    ''' </summary>
+    Public Function GetTenantsToResetRecurringCharges(ByVal RestURL As String, ByVal APIToken As String, ByVal ChargeTypeID As Integer, ByVal PriorRentDate As Date, ByVal UserDefinedFieldID As Integer, ByVal UserDefinedValue As String) As List(Of TenantDisplayModelForRecurringCharges)
+        Dim ReturnList = GetTenantsToResetRecurringCharges(RestURL, APIToken, ChargeTypeID, PriorRentDate)
+        Dim Values = GetTenantUserDefinedValues(RestURL, APIToken, UserDefinedFieldID, ReturnList.Count)
+        For Each x In ReturnList
+            x.UserDefinedFieldID = UserDefinedFieldID
+            x.UserDefinedValue = If(Values.ContainsKey(x.TenantID), Values(x.TenantID), String.Empty)
+        Next
+        Return ReturnList.Where(Function(x) String.Equals(x.UserDefinedValue, If(UserDefinedValue, String.Empty).Trim(), StringComparison.OrdinalIgnoreCase)).ToList()
+    End Function
+
+    ''' <summary>
+    ''' The tenants' values of one user-defined field by TenantID; no request when there are no rows.
+    ''' </summary>
+    Private Function GetTenantUserDefinedValues(ByVal RestURL As String, ByVal APIToken As String, ByVal UserDefinedFieldID As Integer, ByVal RowCount As Integer) As Dictionary(Of Integer, String)
+        If RowCount = 0 Then Return New Dictionary(Of Integer, String)
+        Return GetUserDefinedValueForAllTenants(RestURL, APIToken, UserDefinedFieldID).ValueListOrEmpty.GroupBy(Function(x) x.ParentID).ToDictionary(Function(g) g.Key, Function(g) If(g.First().Value, String.Empty).Trim())
+    End Function
+
     REM return all tenants with balances who can be charged late fees
     Public Function GetCurrentTenantsWithBalanceAndCanChargeLateFees(ByVal RestURL As String, ByVal APIToken As String) As PFDataResponse(Of TenantModelForLateFees)
         Dim rm As New RentManagerAPIHelper

@@ -89,7 +89,7 @@ Public Class BillDetail
         ' Job ids become a comma list, e.g. jobs 12 and 40 give "12,40". Jobs must hold at least
         ' one job, or the IN clause is left empty.
         JobIDs = (From x In Jobs
-                  Select x.id.ToString).ToArray
+                  Select s = x.id.ToString).ToArray
         JobIDList = String.Join(",", JobIDs)
 
         ' The enum goes in as its integer value, so its values must match

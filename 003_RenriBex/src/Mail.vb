@@ -363,8 +363,8 @@ Public Class Mail
             mailCostModel.DocumentPageCount = pdfDoc.GetNumberOfPages.ToString
         End Using
         ' The provider credentials are sent as Base64 of "user:password", the Basic authentication
-        ' form. On .NET 8, Encoding.Default is UTF-8.
-        Dim base64AuthInfo As String = Convert.ToBase64String(Encoding.Default.GetBytes(C2MUserID & ":" & C2MPassword))
+        ' form, with the text encoded as UTF-8.
+        Dim base64AuthInfo As String = Convert.ToBase64String(Encoding.UTF8.GetBytes(C2MUserID & ":" & C2MPassword))
         respCost = c2mJob.GetCostEstimate(C2MRestURL, base64AuthInfo, DocumentClass, Layout, ProductionTime, Envelope, Color, PaperType, PrintOption, MailClass, recipientCount, 0, 0, mailCostModel.DocumentPageCount, PaymentType)
         If respCost.Click2MailStatus <> 0 Then
             mailCostModel.ReturnCode = -2

@@ -669,7 +669,7 @@ Public Class Payment
                 Dim FileStreamWriterName As String = String.Format("Invoice and Charge Details Paid on {0}.csv", CurrentPayment.TransactionDate.ToString("yyyy-MM-dd"))
                 ' WriteAllText replaces any file of the same name, such as one from another
                 ' payment on the same date.
-                File.WriteAllText(TempPath & FileStreamWriterName, filewriting.ToString)
+                IO.File.WriteAllText(TempPath & FileStreamWriterName, filewriting.ToString)
                 Attachments.Add(New Attachment() With {.Path = TempPath & FileStreamWriterName, .MetaTag = FileStreamWriterName})
 
             End If

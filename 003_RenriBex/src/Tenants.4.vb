@@ -490,7 +490,7 @@ Partial Public Class Tenants
     Return PFDataResponse
   End Function
 
-  Public Shared Function ConvertTenantListToString(TenantList As List(Of Tenants)) As String
+  Public Shared Function ConvertTenantListToString(TenantList As IEnumerable(Of Tenants)) As String
     ' Given a list of Tenants, returns a string of Tenant IDs separated by commas; no appended comma at the end
 
     Dim StrReturn As String = String.Empty

@@ -19,10 +19,6 @@ Partial Public Class Tenants
         Public Property Grid1 As List(Of TenantBalanceModel)
 
         Partial Public Class TenantBalanceModel
-            Public Property CustomerID As Integer
-            Public Property EntityID As Integer
-            Public Property SubEntitiesSubEntityID As Integer
-            Public Property Balance As Decimal
         End Class
     End Class
 
@@ -295,12 +291,12 @@ Partial Public Class Tenants
     Public Function GetTenants(RestURL As String, APIToken As String, Filter As GetTenantsParameters) As PFDataResponse(Of Tenants)
         Dim propertyIdString = String.Empty
         If Filter.PropertyIDs IsNot Nothing AndAlso Filter.PropertyIDs.Count > 0 Then
-            propertyIdString = "PropertyID,in,(" + String.Join(",", (From x In Filter.PropertyIDs Select x.ToString).ToArray) + ");"
+            propertyIdString = "PropertyID,in,(" + String.Join(",", (From x In Filter.PropertyIDs Select s = x.ToString).ToArray) + ");"
         End If
 
         Dim tenantIdString = String.Empty
         If Filter.TenantIDs IsNot Nothing AndAlso Filter.TenantIDs.Count > 0 Then
-            tenantIdString = "TenantID,in,(" + String.Join(",", (From x In Filter.TenantIDs Select x.ToString).ToArray) + ");"
+            tenantIdString = "TenantID,in,(" + String.Join(",", (From x In Filter.TenantIDs Select s = x.ToString).ToArray) + ");"
         End If
 
         Dim fromCreateDateString = String.Empty

@@ -292,8 +292,8 @@ Partial Public Class Tenants
         If PFResponse.ReturnCode = 0 And Not String.IsNullOrEmpty(PFResponse.ReturnDataAsJSON) Then
             Dim ThisTenantBalance As TenantModelForBalanceDueReport.TenantBalanceModel
             ' The whole report for past, current and future tenants is fetched and searched here.
-            ' If several rows share the AccountID, FirstOrDefault takes the first one.
-            ThisTenantBalance = Newtonsoft.Json.JsonConvert.DeserializeObject(Of TenantModelForBalanceDueReport)(PFResponse.ReturnDataAsJSON).Grid1.FirstOrDefault(Function(x) x.AccountID = TenantID)
+            ' If several rows share the CustomerID, FirstOrDefault takes the first one.
+            ThisTenantBalance = Newtonsoft.Json.JsonConvert.DeserializeObject(Of TenantModelForBalanceDueReport)(PFResponse.ReturnDataAsJSON).Grid1.FirstOrDefault(Function(x) x.CustomerID = TenantID)
             If Not IsNothing(ThisTenantBalance) Then
                 Return ThisTenantBalance.Balance
             End If
