@@ -14,9 +14,9 @@ Partial Public Class CYNORIAEnergiesCompare
 
         ' The three lookups run in parallel, and WaitAll blocks the load until all finish; a
         ' failure in any of them surfaces as an AggregateException.
-        Dim getAssetUDFs = Task.Run(Function() propertyFuzeUDFAssets.GetActive(RenriBex.Structs.SearchType_Asset))
-        Dim getUnitUDFs = Task.Run(Function() propertyFuzeUDFAssets.GetActive(RenriBex.Structs.SearchType_Unit))
-        Dim getAssetTypes = Task.Run(Function() propertyFuzeAssetTypes.GetActive)
+        Dim getAssetUDFs = Task.Run(Function() propertyFuzeUDFAssets.GetUserDefinedFields(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New RenriBex.UserDefinedFields.GetUserDefinedFieldParams With {.ParentType = RenriBex.Structs.SearchType_Asset}))
+        Dim getUnitUDFs = Task.Run(Function() propertyFuzeUDFAssets.GetUserDefinedFields(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New RenriBex.UserDefinedFields.GetUserDefinedFieldParams With {.ParentType = RenriBex.Structs.SearchType_Unit}))
+        Dim getAssetTypes = Task.Run(Function() propertyFuzeAssetTypes.GetAssetTypes(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New RenriBex.AssetType.GetAssetTypesParms))
         Task.WaitAll(getAssetUDFs, getUnitUDFs, getAssetTypes)
         Dim AssetUDFs As RenriBex.PFDataResponse(Of RenriBex.UserDefinedFields) = getAssetUDFs.Result
         Dim UnitUDFs As RenriBex.PFDataResponse(Of RenriBex.UserDefinedFields) = getUnitUDFs.Result

@@ -26,11 +26,11 @@ Partial Public Class CYNORIAEnergiesCompare
             Dim RMUnits As New Units
             Dim RMUnitResults As PFDataResponse(Of Units)
 
-            RMAssetTask = Task.Run(Function() RMAssets.GetAssets(RentManagerRestURL, RentManagerAPIToken))
-            RMAssetUDVTask = Task.Run(Function() RMAssets.GetUserDefinedValues(RentManagerRestURL, RentManagerAPIToken, RMAssetPremiseUDV_IDsForSearch))
+            RMAssetTask = Task.Run(Function() RMAssets.GetAssets(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New Asset.GetAssetParms With {.IncludeCurrentAssetLocationHistoryProperty = True}))
+            RMAssetUDVTask = Task.Run(Function() RMAssets.GetUserDefinedValues(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New UserDefinedFields.GetUserDefinedValueParms With {.UserDefinedFieldIDs = RMAssetPremiseUDV_IDsForSearch}))
 
-            RMUnitTask = Task.Run(Function() RMUnits.GetUnits(RentManagerRestURL, RentManagerAPIToken))
-            RMUnitUDVTask = Task.Run(Function() RMUnits.GetUserDefinedValues(RentManagerRestURL, RentManagerAPIToken, RMUnitPremiseUDV_IDsForSearch))
+            RMUnitTask = Task.Run(Function() RMUnits.GetUnits(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New Units.UnitFilterParms With {.IncludePropertyInfo = True, .IncludeOccupancyStatusHistoryInfo = True}))
+            RMUnitUDVTask = Task.Run(Function() RMUnits.GetUserDefinedValues(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New UserDefinedFields.GetUserDefinedValueParms With {.UserDefinedFieldIDs = RMUnitPremiseUDV_IDsForSearch}))
 
             ' The four fetches run in parallel on pool threads, but WaitAll blocks the UI thread
             ' until all of them finish. If any fetch throws, WaitAll raises an AggregateException

@@ -63,11 +63,9 @@ Public Class CYNORIAEnergiesPayment
             ' 75.00.
             Dim glDistributions = (From c In checks
                                    From d In c.CheckDetails
-                                   Select New With {
-                                       .PropertyShortName = d.Property.ShortName,
-                                       .UnitName = If(d.Unit.Name, String.Empty),
-                                       .Amount = d.Amount
-                                   }
+                                   Select PropertyShortName = d.Property.ShortName,
+                                       UnitName = If(d.Unit.Name, String.Empty),
+                                       Amount = d.Amount
                                     Group By
                                Key = New With {
                                    .PropertyShortName = PropertyShortName,
@@ -263,7 +261,7 @@ Public Class CYNORIAEnergiesPayment
                 Next
 
                 'Create a check in RM
-                Dim clsResponseData As PFDataResponse(Of Checks) = clsCheck.CreateChecks(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New List(Of Checks) From {clsCheck}, New Checks.CreateChecksParameters() With {
+                Dim clsResponseData As PFDataResponse = clsCheck.CreateChecks(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New List(Of Checks) From {clsCheck}, New Checks.CreateChecksParameters() With {
                     .IgnoreDuplicateCheckNumber = True,
                     .IgnoreOwnerOverdraftCheck = True,
                     .IgnorePropDefaultBankWarning = True

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Newtonsoft.Json
 Imports RenriBex
-Imports EllaLinGlobal
+Imports EllaLin.EllaLinGlobal
 
 Public Class FAttachFilesToTenants
     Private Sub CbSelectTenantFile_Click(sender As Object, e As EventArgs) Handles CbSelectTenantFile.Click
@@ -20,7 +20,7 @@ Public Class FAttachFilesToTenants
                                 MessageBoxIcon.Warning
                 )
             Else
-                Dim oFileDataTable As DataTable = oFileHelper.GetDataTableFromCsv(oOpenFileDialog.FileName, True)
+                Dim oFileDataTable As DataTable = oFileHelper.GetDataTableFromCsvStream(oOpenFileDialog.FileName, True)
 
                 DgvTenants.DataSource = oFileDataTable
                 TxTenantFile.Text = oOpenFileDialog.FileName
@@ -97,7 +97,7 @@ Public Class FAttachFilesToTenants
             ' Maximum, which is the file count.
             PbAttachFilesToTenants.Increment(1)
             sFilename = oFileRow.Cells("FileName").Value.ToString
-            If Not File.Exists(sFilename) Then
+            If Not IO.File.Exists(sFilename) Then
                 oFProcessingResults.DgvProcessingResults.Rows.Add("Check if file exists", PFSettings.Constants.APIResultFailure, $"File does not exist: {oFileRow.Cells("FileName").Value.ToString}")
                 Continue For
             End If

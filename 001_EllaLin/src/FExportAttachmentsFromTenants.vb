@@ -268,7 +268,7 @@ Public Class FExportAttachmentsFromTenants
 
                             ' If the name is taken, a counter is added before the extension:
                             ' "Lease-...pdf", then "Lease-...(1).pdf", "Lease-...(2).pdf".
-                            Do While File.Exists(FilePath)
+                            Do While IO.File.Exists(FilePath)
                                 SeqNumber += 1
                                 FilePath = FilePathBase & "(" & SeqNumber & ")" & FileExtension
                             Loop
@@ -306,7 +306,7 @@ Public Class FExportAttachmentsFromTenants
 
                                     If ChkDeleteRMD.Checked Then
                                         'Delete RMD Files
-                                        File.Delete(FilePath)
+                                        IO.File.Delete(FilePath)
                                     End If
                                 End If
 
