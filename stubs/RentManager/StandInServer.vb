@@ -417,7 +417,12 @@ Public Class StandInServer
         If DataStore.ToInt(row("CreateUserID")) <= 0 Then row("CreateUserID") = session.UserID
         Dim saved = _store.Commit(notes, plans)
         _store.Derive()
-        Return JsonReply(New JArray(saved.Select(Function(r) _query.Project(notes, r, Nothing, Nothing))))
+        Dim answer As New JArray(saved.Select(Function(r) _query.Project(notes, r, Nothing, Nothing)))
+        ' The caller reads the answer into History, whose dates are not nullable: unset values are left out.
+        For Each p In answer.Children(Of JObject)().SelectMany(Function(o) o.Properties()).Where(Function(x) x.Value.Type = JTokenType.Null).ToList()
+            p.Remove()
+        Next
+        Return JsonReply(answer)
     End Function
 
     Private Shared Sub SetValue(item As JObject, name As String, value As JToken)
