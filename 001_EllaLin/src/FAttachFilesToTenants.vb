@@ -150,7 +150,7 @@ Public Class FAttachFilesToTenants
             ' Exactly one tenant must match the account number. Both zero and several matches are
             ' reported and the file is skipped.
             If oTenantData.Rows.Count <> 1 Then
-                oFProcessingResults.DgvProcessingResults.Rows.Add("Get tenant for Account Number", PFSettings.Constants.APIResultFailure, $"Could get Tenant for Account Number {iAccountNumber.ToString}")
+                oFProcessingResults.DgvProcessingResults.Rows.Add("Get tenant for Account Number", PFSettings.Constants.APIResultFailure, $"Could not get Tenant for Account Number {iAccountNumber.ToString}")
                 Continue For
             End If
             iTenantID = CInt(oTenantData(0)("TenantID"))
