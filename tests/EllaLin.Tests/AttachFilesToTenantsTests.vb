@@ -4,9 +4,10 @@ Imports EllaLin
 Public Class AttachFilesToTenantsTests
 
     ''' <summary>Opens the tool with a tenant CSV (account numbers in "Acct") and the given files listed.</summary>
-    Private Shared Function OpenWithFiles(rm As StandIn, folder As String, ParamArray files As String()) As FAttachFilesToTenants
+    Private Shared Function OpenWithFiles(rm As StandIn, ParamArray files As String()) As FAttachFilesToTenants
         Dim main = rm.LogIn()
         Dim form = StandIn.OpenTool(Of FAttachFilesToTenants)(main, main.TsbAttachFilesToTenants)
+        Dim folder = Directory.CreateDirectory(Path.Combine(rm.Outbox, "files")).FullName
         Dim csv = Path.Combine(folder, "tenants.csv")
         File.WriteAllText(csv, "Name,Acct" & vbCrLf & "Alice,1001" & vbCrLf & "Nobody,9999" & vbCrLf & "Brian,1002" & vbCrLf)
         form.DgvTenants.DataSource = New RenriBex.FileHelper().GetDataTableFromCsvStream(csv, True)
@@ -30,9 +31,8 @@ Public Class AttachFilesToTenantsTests
 
     <Fact>
     Public Sub AttachingMakesANoteWithTheFileOnTheRowsTenantAndListsAnUnknownRowAsFailed()
-        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
         Using rm As New StandIn, answered As New Dialogs(Dialogs.Yes)
-            Dim form = OpenWithFiles(rm, folder, "lease_3.pdf", "lease_2.pdf")
+            Dim form = OpenWithFiles(rm, "lease_3.pdf", "lease_2.pdf")
             form.CbAttachFiles.PerformClick()
 
             Dim grid = Results()
@@ -57,9 +57,8 @@ Public Class AttachFilesToTenantsTests
     <InlineData("", "_", "You must enter note text for the history note.")>
     <InlineData("Scanned lease", "__", "The filename separator must be one and only one character.")>
     Public Sub AnInputTheCodeRefusesShowsItsMessageAndAttachesNothing(text As String, separator As String, message As String)
-        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
         Using rm As New StandIn, answered As New Dialogs
-            Dim form = OpenWithFiles(rm, folder, "lease_1.pdf")
+            Dim form = OpenWithFiles(rm, "lease_1.pdf")
             form.TxHistoryText.Text = text
             form.TxFilenameSeparator.Text = separator
             form.CbAttachFiles.PerformClick()
@@ -75,9 +74,8 @@ Public Class AttachFilesToTenantsTests
     <InlineData("lease_4.pdf", "Row number 4 is not a valid row")>
     <InlineData("lease_1", "no valid extension")>
     Public Sub AFileNameThatNamesNoRowIsListedAsFailed(name As String, message As String)
-        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
         Using rm As New StandIn, answered As New Dialogs(Dialogs.Yes)
-            OpenWithFiles(rm, folder, name).CbAttachFiles.PerformClick()
+            OpenWithFiles(rm, name).CbAttachFiles.PerformClick()
             Assert.Equal("Failure", Results().Rows(0).Cells("Result").Value)
             Assert.Contains(message, Results().Rows(0).Cells("Message").Value)
             Assert.Equal(7, rm.Rows("HistoryNotes").Count)
