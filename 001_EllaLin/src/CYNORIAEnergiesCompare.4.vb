@@ -45,8 +45,8 @@ Partial Public Class CYNORIAEnergiesCompare
 
             ' The inner Join keeps only assets that have a premise UDV whose value is not "NONE",
             ' ignoring case. An asset with two such UDVs yields two rows. The Group Join with
-            ' DefaultIfEmpty keeps assets that have no compare UDV, marking them with -1 IDs and
-            ' an empty CompareValue.
+            ' DefaultIfEmpty keeps assets that have no compare UDV, marking them with the compare
+            ' field, a -1 value ID (a new value) and an empty CompareValue.
             Dim RMAssetsFiltered = (From asst In RMAssetResults.ValueListOrEmpty
                                     Join udv In RMAssetUDVResults.ValueListOrEmpty.Where(Function(x) x.UserDefinedFieldID = CboRentManagerAssetUDFPremiseID.SelectedValue And x.Value.ToUpper <> "NONE".ToUpper) On asst.AssetID Equals udv.ParentID
                                     Group Join udvCompare In RMAssetUDVResults.ValueListOrEmpty.Where(Function(x) x.UserDefinedFieldID = CboRentManagerAssetUDFCompare.SelectedValue) On asst.AssetID Equals udvCompare.ParentID
@@ -56,7 +56,7 @@ Partial Public Class CYNORIAEnergiesCompare
                                         .PropertyShortName = asst.CurrentAssetLocationHistory.Property.ShortName,
                                         .AssetID = asst.AssetID,
                                         .PremiseID = udv.Value,
-                                        .CompareUDFID = If(Compare Is Nothing, -1, Compare.UserDefinedFieldID),
+                                        .CompareUDFID = If(Compare Is Nothing, CboRentManagerAssetUDFCompare.SelectedValue, Compare.UserDefinedFieldID),
                                         .CompareUDVID = If(Compare Is Nothing, -1, Compare.UserDefinedValueID),
                                         .CompareValue = If(Compare Is Nothing, String.Empty, Compare.Value)}).ToList
 
@@ -88,7 +88,7 @@ Partial Public Class CYNORIAEnergiesCompare
                                         .LastMoveInDate = maxOrNullOccupancyObject.StartDate,
                                         .LastMoveOutDate = maxOrNullOccupancyObject.EndDate,
                                         .PremiseID = udvPremiseID.Value,
-                                        .CompareUDFID = If(Compare Is Nothing, -1, Compare.UserDefinedFieldID),
+                                        .CompareUDFID = If(Compare Is Nothing, CboRentManagerUnitUDFCompare.SelectedValue, Compare.UserDefinedFieldID),
                                         .CompareUDVID = If(Compare Is Nothing, -1, Compare.UserDefinedValueID),
                                         .CompareValue = If(Compare Is Nothing, String.Empty, Compare.Value)}).ToList
 
