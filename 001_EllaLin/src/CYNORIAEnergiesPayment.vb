@@ -64,7 +64,7 @@ Public Class CYNORIAEnergiesPayment
             Dim glDistributions = (From c In checks
                                    From d In c.CheckDetails
                                    Select PropertyShortName = d.Property.ShortName,
-                                       UnitName = If(d.Unit.Name, String.Empty),
+                                       UnitName = If(d.Unit?.Name, String.Empty),
                                        Amount = d.Amount
                                     Group By
                                Key = New With {
@@ -383,7 +383,7 @@ Public Class CYNORIAEnergiesPayment
         Dim strUnit As String = CboWEEnergiesColumnUnit.Text
         Dim strBillDueDate As String = CboWEEnergiesColumnBillDueDate.Text
 
-        For Each objColumn As DataGridViewColumn In DgvWEEnergiesData.Columns
+        For Each objColumn As DataGridViewColumn In DgvWEEnergiesData.Columns.Cast(Of DataGridViewColumn).ToList
             ' Only unmapped columns are toggled, so the six mapped columns always stay visible.
             If objColumn.Name <> strBalance And objColumn.Name <> strAccountNumber And objColumn.Name <> strPremiseID And objColumn.Name <> strProperty And objColumn.Name <> strUnit And objColumn.Name <> strBillDueDate Then
                 objColumn.Visible = Not ChkHideAllOtherColumns.Checked
@@ -391,7 +391,7 @@ Public Class CYNORIAEnergiesPayment
             ' A Decimal column named Paid is inserted at the Balance column's index, pushing
             ' Balance one place to the right.
             If objColumn.Name = strBalance Then
-                Dim colPaid As New DataGridViewColumn With {
+                Dim colPaid As New DataGridViewTextBoxColumn With {
                     .Name = "Paid",
                     .ValueType = GetType(Decimal)
                 }
