@@ -26,9 +26,11 @@ Public Class WEEnergiesCompareTests
     Private Shared Function Compare(rm As StandIn, ParamArray rows As String()) As EllaLin.CYNORIAEnergiesCompare
         Dim main = rm.LogIn()
         Dim form = StandIn.OpenTool(Of EllaLin.CYNORIAEnergiesCompare)(main, main.TsbWEEnergiesCompare)
-        Using New Dialogs(PickFile(Csv({"Property,Unit,Premise ID,Account Number,Account Status"}.Concat(rows).ToArray())))
+        Dim fileName = Csv({"Property,Unit,Premise ID,Account Number,Account Status"}.Concat(rows).ToArray())
+        Using New Dialogs(PickFile(fileName))
             form.CbSelectImportFile.PerformClick()
         End Using
+        File.Delete(fileName)
         form.CboWEEnergiesColumnProperty.Text = "Property"
         form.CboWEEnergiesColumnUnit.Text = "Unit"
         form.CboWEEnergiesColumnPremiseID.Text = "Premise ID"

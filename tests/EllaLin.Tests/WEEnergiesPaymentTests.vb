@@ -50,6 +50,7 @@ Public Class WEEnergiesPaymentTests
                 form.CbSelectImportFile.PerformClick()
             End Using
             Assert.Equal(5, form.DgvWEEnergiesData.Rows.Count)
+            File.Delete(csv)
         End Using
     End Sub
 
