@@ -21,11 +21,13 @@ Public Class ChargeLateFeesTests
         Return String.Join(";", f.DgvTenants.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("TenantID").Value & ":" & String.Join("/", figures.Select(Function(c) CDec(r.Cells(c).Value).ToString("0.##")))))
     End Function
 
-    <Fact>
-    Public Sub ChargingTheSelectedTenantsCreatesOneLateFeeEach()
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub ChargingTheSelectedTenantsCreatesOneLateFeeEach(appendMonthYear As Boolean)
         Using rm As New StandIn
             Dim f = Open(rm)
-            f.ChkAppendMonthYear.Checked = True
+            f.ChkAppendMonthYear.Checked = appendMonthYear
             f.CbRefresh.PerformClick()
             Assert.Equal("Total Tenants: 4", f.LblTotalTenants.Text)
             Assert.Equal("2:0/1150/0/500/650;3:-50/1100/100/0/950;5:0/1250/0/0/1250;9:0/975/0/0/975",
@@ -44,7 +46,7 @@ Public Class ChargeLateFeesTests
                 Assert.Contains("add a $50.00 Late Fee charge to 2 tenants", answered.Text)
                 Assert.Contains("2 late fee charges assessed!", answered.Text)
             End Using
-            Dim memo = $"Late fee - {MonthName(Today.Month)} {Today.Year}"
+            Dim memo = "Late fee" & If(appendMonthYear, $" - {MonthName(Today.Month)} {Today.Year}", "")
             Assert.Equal({$"3/3/1/2/50.00/{memo}/{Today:d}", $"9/9/3/2/50.00/{memo}/{Today:d}"},
                          rm.Rows("Charges").Skip(before).Select(Function(c) $"{c("AccountID")}/{c("UnitID")}/{c("PropertyID")}/{c("ChargeTypeID")}/{CDec(c("Amount")):0.00}/{c("Comment")}/{CDate(c("TransactionDate")):d}"))
         End Using
