@@ -38,7 +38,7 @@ Public Class EditChargesTests
             End Using
             Assert.StartsWith("9:1234.5:Rent;10:999:Rent;11:1100:Rent - adjusted;16:1180:Rent;", Listed(f))
             Assert.Equal({"9:1234.50:Rent:1", "10:999.00:Rent:1", "11:1100.00:Rent - adjusted:1"},
-                         rm.Rows("Charges").Take(11).Skip(8).Select(Function(c) $"{c("ChargeID")}:{CDec(c("Amount")):0.00}:{c("Comment")}:{c("ChargeTypeID")}"))
+                         rm.Rows("Charges").Where(Function(c) {9, 10, 11}.Contains(CInt(c("ChargeID")))).Select(Function(c) $"{c("ChargeID")}:{CDec(c("Amount")):0.00}:{c("Comment")}:{c("ChargeTypeID")}"))
         End Using
     End Sub
 

@@ -31,16 +31,18 @@ Public Class ResetRecurringChargesTests
             f.TsmiCopyAllRows.PerformClick()
             Assert.Contains("Clark, Irene", Clipboard.GetText().Split({vbCrLf}, StringSplitOptions.None)(8))
 
+            Dim before = rm.Rows("RecurringCharges").Count
             Using answered As New Dialogs(Dialogs.Yes)
                 f.CbUpdate.PerformClick()
                 Assert.Contains("each of the 2 rows selected", answered.Text)
                 Assert.Contains("2 recurring charges modified!" & vbCrLf & vbCrLf & "2 recurring charges added!", answered.Text)
             End Using
             Dim newDate = New Date(Today.Year, Today.Month, 1)
-            Assert.Equal({$"1/1/1/Tenant/1/1200.00/Rent/{newDate:yyyy-MM-dd}/", $"5/5/6/Tenant/1/1250.00/Rent/{newDate:yyyy-MM-dd}/",
-                          $"13/1/1/Tenant/1/1150.00//2023-06-01/{newDate.AddDays(-1):yyyy-MM-dd}", $"14/5/6/Tenant/1/1200.00//2023-06-01/{newDate.AddDays(-1):yyyy-MM-dd}"},
-                         rm.Rows("RecurringCharges").Where(Function(r) {1, 5, 13, 14}.Contains(CInt(r("RecurringChargeID")))).Select(Function(r) $"{r("RecurringChargeID")}/{r("EntityKeyID")}/{r("UnitID")}/{r("EntityType")}/{r("ChargeTypeID")}/{CDec(r("Amount")):0.00}/{r("Comment")}/{r("FromDate"):yyyy-MM-dd}/{r("ToDate"):yyyy-MM-dd}"))
-            Assert.Equal(14, rm.Rows("RecurringCharges").Count)
+            Dim show = Function(r As Newtonsoft.Json.Linq.JObject) $"{r("EntityKeyID")}/{r("UnitID")}/{r("EntityType")}/{r("ChargeTypeID")}/{CDec(r("Amount")):0.00}/{r("Comment")}/{r("FromDate"):yyyy-MM-dd}/{r("ToDate"):yyyy-MM-dd}"
+            Assert.Equal({$"1/1/Tenant/1/1200.00/Rent/{newDate:yyyy-MM-dd}/", $"5/6/Tenant/1/1250.00/Rent/{newDate:yyyy-MM-dd}/"},
+                         rm.Rows("RecurringCharges").Where(Function(r) {1, 5}.Contains(CInt(r("RecurringChargeID")))).Select(show))
+            Assert.Equal({$"1/1/Tenant/1/1150.00//2023-06-01/{newDate.AddDays(-1):yyyy-MM-dd}", $"5/6/Tenant/1/1200.00//2023-06-01/{newDate.AddDays(-1):yyyy-MM-dd}"},
+                         rm.Rows("RecurringCharges").Skip(before).Select(show))
 
             f.CbRefresh.PerformClick()
             Assert.StartsWith($"1:1150/1200/{newDate:yyyy-MM-dd};", Listed(f))
@@ -77,12 +79,13 @@ Public Class ResetRecurringChargesTests
             ' Another user deletes the charge after the refresh.
             Dim charges = rm.Server.Data.Resource("RecurringCharges")
             charges.Remove(charges.Find(1))
+            Dim before = charges.Rows.Count
             Using answered As New Dialogs(Dialogs.Yes)
                 f.CbUpdate.PerformClick()
                 Assert.Contains("Recurring charge NOT modified." & vbCrLf & "RecurringCharges record 1 was not found.", answered.Text)
                 Assert.Contains("Recurring charge NOT added because", answered.Text)
             End Using
-            Assert.Equal(11, charges.Rows.Count)
+            Assert.Equal(before, charges.Rows.Count)
         End Using
     End Sub
 End Class
