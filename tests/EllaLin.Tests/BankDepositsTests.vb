@@ -3,12 +3,8 @@ Imports EllaLin
 Public Class BankDepositsTests
 
     ''' <summary>Lists the banks, then refreshes all or the chosen banks over this month with prior years.</summary>
-    <Theory>
-    <InlineData("0", "")>
-    <InlineData("2", "")>
-    <InlineData("2", "2")>
-    <InlineData("1", "1,3")>
-    Public Sub RefreshFillsTheDayByYearTableFromTheDeposits(years As String, banks As String)
+    <Fact>
+    Public Sub RefreshFillsTheDayByYearTableFromTheDeposits()
         Using rm As New StandIn
             Dim main = rm.LogIn()
             Dim f = StandIn.OpenTool(Of FBankDeposits)(main, main.TsbDeposits)
@@ -16,24 +12,25 @@ Public Class BankDepositsTests
             Assert.Equal(rm.Rows("Banks").OrderBy(Function(b) CInt(b("SortOrder"))).Select(Function(b) CStr(b("Name"))), listed)
             Assert.Equal({"Name"}, f.DgvBanks.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.Name))
 
-            Dim ids = banks.Split({","c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) CInt(s)).ToArray()
-            f.RbSelectedBanks.Checked = ids.Length > 0
-            f.DgvBanks.ClearSelection()
-            For Each r As DataGridViewRow In f.DgvBanks.Rows
-                r.Selected = ids.Contains(CInt(r.Cells("BankID").Value))
+            Dim runs As (Years As String, Banks As Integer())() = {("0", {}), ("2", {}), ("2", {2}), ("1", {1, 3})}
+            For Each run In runs
+                f.RbSelectedBanks.Checked = run.Banks.Length > 0
+                f.DgvBanks.ClearSelection()
+                For Each r As DataGridViewRow In f.DgvBanks.Rows
+                    r.Selected = run.Banks.Contains(CInt(r.Cells("BankID").Value))
+                Next
+                f.TxYears.Text = run.Years
+                f.CbRefresh.PerformClick()
+
+                Dim table = AssertPivot(rm, f, run.Banks)
+                Dim total = table.Rows(table.Rows.Count - 1)
+                Assert.True(CDec(total(1)) > 0)
+                f.DgvDeposits.ClearSelection()
+                f.DgvDeposits.Rows(table.Rows.Count - 1).Selected = True
+                f.TsmiCopySelectedToClipboard.PerformClick()
+                Assert.Equal(String.Join(vbTab, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)) & vbCrLf &
+                             "TOTAL" & String.Concat(total.ItemArray.Skip(1).Select(Function(v) vbTab & CDec(v).ToString("N2"))), Clipboard.GetText())
             Next
-            f.TxYears.Text = years
-            f.CbRefresh.PerformClick()
-
-            Dim table = AssertPivot(rm, f, ids)
-            Assert.True(CDec(table.Rows(table.Rows.Count - 1)(1)) > 0)
-
-            f.DgvDeposits.ClearSelection()
-            f.DgvDeposits.Rows(table.Rows.Count - 1).Selected = True
-            f.TsmiCopySelectedToClipboard.PerformClick()
-            Assert.Equal(String.Join(vbTab, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)) & vbCrLf &
-                         "TOTAL" & String.Concat(table.Rows(table.Rows.Count - 1).ItemArray.Skip(1).Select(Function(v) vbTab & CDec(v).ToString("N2"))),
-                         Clipboard.GetText())
         End Using
     End Sub
 
