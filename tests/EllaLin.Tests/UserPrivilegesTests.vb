@@ -1,0 +1,47 @@
+Imports EllaLin
+
+Public Class UserPrivilegesTests
+
+    ''' <summary>The stored privilege values of a user, as "field=value" by field ID.</summary>
+    Private Shared Function Stored(rm As StandIn, userID As Integer) As String
+        Return String.Join(",", rm.Rows("Users/UserDefinedValues").Where(Function(r) CInt(r("ParentID")) = userID) _
+            .OrderBy(Function(r) CInt(r("UserDefinedFieldID"))).Select(Function(r) $"{r("UserDefinedFieldID")}={r("Value")}"))
+    End Function
+
+    Private Shared Sub SelectUser(form As FUserPrivileges, userName As String)
+        Dim row = form.DgvUsers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("Username").Value) = userName)
+        form.DgvUsers.CurrentCell = row.Cells("Username")
+    End Sub
+
+    <Fact>
+    Public Sub SavedPrivilegesChangeTheToolsOfTheUsersNextLogin()
+        Using rm As New StandIn, answered As New Dialogs
+            Dim main = rm.LogIn()
+            Dim form = StandIn.OpenTool(Of FUserPrivileges)(main, main.TsbUserPrivileges)
+            Assert.Equal({"admin", "clerk", "jdoe"}, form.DgvUsers.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("Username").Value)))
+            SelectUser(form, "clerk")
+            Assert.True(form.ChkCanUseLateFees.Checked)
+            Assert.True(form.ChkCanUseBankDeposits.Checked)
+            Assert.False(form.ChkCanUseRecurringCharges.Checked)
+            Assert.False(form.ChkCanUseCheckDetails.Checked)
+            form.ChkCanUseLateFees.Checked = False
+            form.ChkCanUseCheckDetails.Checked = True
+            form.CbSave.PerformClick()
+            Assert.Equal("", answered.Text)
+            Assert.Equal("101=False,102=True,103=True,104=True,105=False,106=False,107=False,108=False,109=False,110=False", Stored(rm, 2))
+            Assert.Equal("TsbAttachFilesToTenants,TsbCheckDetails,TsbDeposits", LoginTests.ShownTools(rm.LogIn("clerk", "clerk123")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFailedPrivilegesLoadShowsItsError()
+        ' The grid selects again when the form is disposed, so the dialogs are answered until the end.
+        Using answered As New Dialogs, rm As New StandIn
+            Dim main = rm.LogIn()
+            Dim form = StandIn.OpenTool(Of FUserPrivileges)(main, main.TsbUserPrivileges)
+            rm.Server.Data.Resources.Remove("Users/UserDefinedValues")
+            SelectUser(form, "jdoe")
+            Assert.StartsWith("Error Loading User Privileges: ", answered.Text)
+        End Using
+    End Sub
+End Class
