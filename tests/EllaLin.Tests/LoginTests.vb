@@ -43,6 +43,8 @@ Public Class LoginTests
     Public Sub TheChosenLocationAndUserNameComeBackAfterExit()
         Try
             Using rm As New StandIn
+                EllaLin.My.MySettings.Default.LastLoginUserID = ""
+                EllaLin.My.MySettings.Default.LastLocationID = 0
                 Dim login As New FLogin
                 login.Show()
                 Assert.Equal({"Caldezo Main Office", "Caldezo North Portfolio"}, CType(login.CboLocations.DataSource, DataTable).AsEnumerable().Select(Function(r) r.Field(Of String)("LocationFriendlyName")))

@@ -50,10 +50,10 @@ Public Class MainWindowTests
                 Dim main = rm.LogIn(user, password)
                 Dim offered As String = Nothing
                 Dim pick As Action(Of Form) = Sub(f)
-                                                  Dim cbo = CType(f, FSelectLocation).CboLocations
-                                                  offered = String.Join(",", CType(cbo.DataSource, DataTable).AsEnumerable().Select(Function(r) r.Field(Of Integer)("LocationID")))
-                                                  cbo.SelectedValue = 2
-                                                  f.DialogResult = If(ok, DialogResult.OK, DialogResult.Cancel)
+                                                  Dim dialog = CType(f, FSelectLocation)
+                                                  offered = String.Join(",", CType(dialog.CboLocations.DataSource, DataTable).AsEnumerable().Select(Function(r) r.Field(Of Integer)("LocationID")))
+                                                  dialog.CboLocations.SelectedValue = 2
+                                                  Call If(ok, dialog.CbOK, dialog.CbCancel).PerformClick()
                                               End Sub
                 Using answered As New Dialogs(pick)
                     main.TsbChangeLocation.PerformClick()
@@ -77,7 +77,7 @@ Public Class MainWindowTests
             Using answered As New Dialogs(Sub(f)
                                               Dim about = CType(f, FAbout)
                                               labels = about.LblTitle.Text & "|" & about.LblVersion.Text
-                                              f.DialogResult = DialogResult.OK
+                                              about.CbOK.PerformClick()
                                           End Sub)
                 main.TsbAbout.PerformClick()
                 Assert.StartsWith("About EllaLin: ", answered.Text)
