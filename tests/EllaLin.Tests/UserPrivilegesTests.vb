@@ -19,6 +19,7 @@ Public Class UserPrivilegesTests
             Dim main = rm.LogIn()
             Dim form = StandIn.OpenTool(Of FUserPrivileges)(main, main.TsbUserPrivileges)
             Assert.Equal({"admin", "clerk", "jdoe"}, form.DgvUsers.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("Username").Value)))
+            Assert.Equal({"User"}, form.DgvUsers.Columns.Cast(Of DataGridViewColumn)().Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
             SelectUser(form, "clerk")
             Assert.True(form.ChkCanUseLateFees.Checked)
             Assert.True(form.ChkCanUseBankDeposits.Checked)
@@ -33,15 +34,18 @@ Public Class UserPrivilegesTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub AFailedPrivilegesLoadShowsItsError()
+    <Theory>
+    <InlineData(False, "Error Loading User Privileges: There is no resource at /Users/UserDefinedValues.")>
+    <InlineData(True, "Error Saving Privileges: There is no resource at /Users/UserDefinedValues.")>
+    Public Sub AFailedPrivilegesLoadOrSaveShowsItsError(saving As Boolean, message As String)
         ' The grid selects again when the form is disposed, so the dialogs are answered until the end.
         Using answered As New Dialogs, rm As New StandIn
             Dim main = rm.LogIn()
             Dim form = StandIn.OpenTool(Of FUserPrivileges)(main, main.TsbUserPrivileges)
+            SelectUser(form, "clerk")
             rm.Server.Data.Resources.Remove("Users/UserDefinedValues")
-            SelectUser(form, "jdoe")
-            Assert.StartsWith("Error Loading User Privileges: ", answered.Text)
+            If saving Then form.CbSave.PerformClick() Else SelectUser(form, "jdoe")
+            Assert.Equal(message, answered.Shown.First())
         End Using
     End Sub
 End Class
