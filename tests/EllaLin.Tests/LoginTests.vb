@@ -86,8 +86,7 @@ Public Class LoginTests
         Using rm As New StandIn, answered As New Dialogs
             rm.Server.Data.Resources.Remove("Users/UserDefinedValues")
             Assert.Null(rm.LogIn())
-            Assert.Contains("Error Getting User Privileges: ", answered.Text)
-            Assert.Contains("/Users/UserDefinedValues", answered.Text)
+            Assert.Equal("Error Getting User Privileges: There is no resource at /Users/UserDefinedValues.", answered.Text)
         End Using
     End Sub
 

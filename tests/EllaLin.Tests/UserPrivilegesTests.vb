@@ -8,6 +8,13 @@ Public Class UserPrivilegesTests
             .OrderBy(Function(r) CInt(r("UserDefinedFieldID"))).Select(Function(r) $"{r("UserDefinedFieldID")}={r("Value")}"))
     End Function
 
+    ''' <summary>The ten privilege boxes in the order of their fields, 1 for checked.</summary>
+    Private Shared Function Flags(form As FUserPrivileges) As String
+        Return String.Concat({form.ChkCanAssignPermissionsToUsers, form.ChkCanUseAttachFilesToTenants, form.ChkCanUseBankDeposits, form.ChkCanUseCheckDetails,
+            form.ChkCanUseEditCharges, form.ChkCanUseExportFiles, form.ChkCanUseLateFees, form.ChkCanUseRecurringCharges, form.ChkCanUseWEEnergiesCompare,
+            form.ChkCanUseWEEnergiesPayment}.Select(Function(c) If(c.Checked, "1", "0")))
+    End Function
+
     Private Shared Sub SelectUser(form As FUserPrivileges, userName As String)
         Dim row = form.DgvUsers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("Username").Value) = userName)
         form.DgvUsers.CurrentCell = row.Cells("Username")
@@ -20,11 +27,9 @@ Public Class UserPrivilegesTests
             Dim form = StandIn.OpenTool(Of FUserPrivileges)(main, main.TsbUserPrivileges)
             Assert.Equal({"admin", "clerk", "jdoe"}, form.DgvUsers.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("Username").Value)))
             Assert.Equal({"User"}, form.DgvUsers.Columns.Cast(Of DataGridViewColumn)().Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
+            Assert.Equal("1111111111", Flags(form))
             SelectUser(form, "clerk")
-            Assert.True(form.ChkCanUseLateFees.Checked)
-            Assert.True(form.ChkCanUseBankDeposits.Checked)
-            Assert.False(form.ChkCanUseRecurringCharges.Checked)
-            Assert.False(form.ChkCanUseCheckDetails.Checked)
+            Assert.Equal("0110001000", Flags(form))
             form.ChkCanUseLateFees.Checked = False
             form.ChkCanUseCheckDetails.Checked = True
             form.CbSave.PerformClick()
