@@ -69,6 +69,18 @@ Public Class LoginTests
     End Sub
 
     <Fact>
+    Public Sub WithOneLocationThePickerIsHiddenAndThatLocationChosen()
+        Using rm As New StandIn
+            rm.Rows("Locations").RemoveAt(1)
+            Dim login As New FLogin
+            login.Show()
+            Assert.False(login.CboLocations.Visible)
+            Assert.False(login.LbLocations.Visible)
+            Assert.Equal(1, login.CboLocations.SelectedValue)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ThePartnerTokenShowsEveryToolAtLocationOne()
         Using rm As New StandIn
             Dim login As New FLogin
