@@ -4,6 +4,9 @@ Public Class WEEnergiesCompareTests
 
     ''' <summary>Writes a WE Energies CSV into the temp folder and hands back its path.</summary>
     Friend Shared Function Csv(ParamArray lines As String()) As String
+        ' Mono's file dialog hangs when the folder it last showed is gone: it starts without its saved state.
+        Dim dialogState = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".mono", "mwf_config")
+        If File.Exists(dialogState) Then File.Delete(dialogState)
         Dim fileName = Path.Combine(Path.GetTempPath(), "we-" & Guid.NewGuid().ToString("N") & ".csv")
         File.WriteAllLines(fileName, lines)
         Return fileName
