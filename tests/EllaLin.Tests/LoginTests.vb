@@ -41,31 +41,27 @@ Public Class LoginTests
 
     <Fact>
     Public Sub TheChosenLocationAndUserNameComeBackAfterExit()
-        Try
-            Using rm As New StandIn
-                EllaLin.My.MySettings.Default.LastLoginUserID = ""
-                EllaLin.My.MySettings.Default.LastLocationID = 0
-                Dim login As New FLogin
-                login.Show()
-                Assert.Equal({"Caldezo Main Office", "Caldezo North Portfolio"}, CType(login.CboLocations.DataSource, DataTable).AsEnumerable().Select(Function(r) r.Field(Of String)("LocationFriendlyName")))
-                Assert.True(login.CboLocations.Visible)
-                login.CboLocations.SelectedValue = 2
-                login.TxtUserName.Text = "jdoe"
-                login.TxtPassword.Text = "jdoe123"
-                login.CbOK.PerformClick()
-                Dim main = Application.OpenForms.OfType(Of FMDIMain)().Single()
-                Assert.Equal("Current Location: Caldezo North Portfolio", main.TsslLocation.Text)
-                main.TsbExit.PerformClick()
-                Assert.True(main.IsDisposed)
-                Assert.Equal(2, EllaLin.My.MySettings.Default.LastLocationID)
-                Dim nextLogin As New FLogin
-                nextLogin.Show()
-                Assert.Equal("jdoe", nextLogin.TxtUserName.Text)
-                Assert.Equal(2, nextLogin.CboLocations.SelectedValue)
-            End Using
-        Finally
-            EllaLinGlobal.PFSettings.RentManagerLocation = 1
-        End Try
+        Using rm As New StandIn
+            EllaLin.My.MySettings.Default.LastLoginUserID = ""
+            EllaLin.My.MySettings.Default.LastLocationID = 0
+            Dim login As New FLogin
+            login.Show()
+            Assert.Equal({"Caldezo Main Office", "Caldezo North Portfolio"}, CType(login.CboLocations.DataSource, DataTable).AsEnumerable().Select(Function(r) r.Field(Of String)("LocationFriendlyName")))
+            Assert.True(login.CboLocations.Visible)
+            login.CboLocations.SelectedValue = 2
+            login.TxtUserName.Text = "jdoe"
+            login.TxtPassword.Text = "jdoe123"
+            login.CbOK.PerformClick()
+            Dim main = Application.OpenForms.OfType(Of FMDIMain)().Single()
+            Assert.Equal("Current Location: Caldezo North Portfolio", main.TsslLocation.Text)
+            main.TsbExit.PerformClick()
+            Assert.True(main.IsDisposed)
+            Assert.Equal(2, EllaLin.My.MySettings.Default.LastLocationID)
+            Dim nextLogin As New FLogin
+            nextLogin.Show()
+            Assert.Equal("jdoe", nextLogin.TxtUserName.Text)
+            Assert.Equal(2, nextLogin.CboLocations.SelectedValue)
+        End Using
     End Sub
 
     <Fact>

@@ -45,28 +45,24 @@ Public Class MainWindowTests
     <InlineData("admin", "admin123", False, "Caldezo Main Office", 1, "")>
     <InlineData("clerk", "clerk123", True, "Caldezo Main Office", 1, "EllaLin: Could not change location")>
     Public Sub ChangeLocationSwitchesToTheChosenLocation(user As String, password As String, ok As Boolean, shown As String, location As Integer, message As String)
-        Try
-            Using rm As New StandIn
-                Dim main = rm.LogIn(user, password)
-                Dim offered As String = Nothing
-                Dim pick As Action(Of Form) = Sub(f)
-                                                  Dim dialog = CType(f, FSelectLocation)
-                                                  offered = String.Join(",", CType(dialog.CboLocations.DataSource, DataTable).AsEnumerable().Select(Function(r) r.Field(Of Integer)("LocationID")))
-                                                  dialog.CboLocations.SelectedValue = 2
-                                                  Call If(ok, dialog.CbOK, dialog.CbCancel).PerformClick()
-                                              End Sub
-                Using answered As New Dialogs(pick)
-                    main.TsbChangeLocation.PerformClick()
-                    Assert.Equal(message, String.Join(vbLf, answered.Shown.Skip(1)))
-                End Using
-                Assert.Equal("1,2", offered)
-                Assert.Equal("Current Location: " & shown, main.TsslLocation.Text)
-                Assert.Equal(shown, LocationOf(EllaLinGlobal.PFSecurity.APIToken))
-                Assert.Equal(location, EllaLinGlobal.PFSettings.RentManagerLocation)
+        Using rm As New StandIn
+            Dim main = rm.LogIn(user, password)
+            Dim offered As String = Nothing
+            Dim pick As Action(Of Form) = Sub(f)
+                                              Dim dialog = CType(f, FSelectLocation)
+                                              offered = String.Join(",", CType(dialog.CboLocations.DataSource, DataTable).AsEnumerable().Select(Function(r) r.Field(Of Integer)("LocationID")))
+                                              dialog.CboLocations.SelectedValue = 2
+                                              Call If(ok, dialog.CbOK, dialog.CbCancel).PerformClick()
+                                          End Sub
+            Using answered As New Dialogs(pick)
+                main.TsbChangeLocation.PerformClick()
+                Assert.Equal(message, String.Join(vbLf, answered.Shown.Skip(1)))
             End Using
-        Finally
-            EllaLinGlobal.PFSettings.RentManagerLocation = 1
-        End Try
+            Assert.Equal("1,2", offered)
+            Assert.Equal("Current Location: " & shown, main.TsslLocation.Text)
+            Assert.Equal(shown, LocationOf(EllaLinGlobal.PFSecurity.APIToken))
+            Assert.Equal(location, EllaLinGlobal.PFSettings.RentManagerLocation)
+        End Using
     End Sub
 
     <Fact>

@@ -6,8 +6,8 @@ Imports RentManager
 
 ''' <summary>
 ''' Each test runs the program against its own Rent Manager stand-in, started from the shipped data
-''' on a free loopback port; the program's setting points at it. Disposing stops it and closes the
-''' forms the test left open.
+''' on a free loopback port; the program's setting points at it, with no one signed in at location 1.
+''' Disposing stops it and closes the forms the test left open.
 ''' </summary>
 Public NotInheritable Class StandIn
     Implements IDisposable
@@ -20,6 +20,7 @@ Public NotInheritable Class StandIn
         Server.Start(0)
         EllaLin.My.MySettings.Default("RentManagerRestURL") = Server.BaseUrl
         EllaLin.EllaLinGlobal.PFSecurity = New EllaLin.CaldezoSecurity
+        EllaLin.EllaLinGlobal.PFSettings.RentManagerLocation = 1
     End Sub
 
     ''' <summary>The rows of one of the stand-in's resources, as it holds them now.</summary>
