@@ -98,7 +98,7 @@ Public Class FCheckDetails
                                                              .AccountType = CheckDetails.Check.AccountType,
                                                              .Reference = CheckDetails.Check.Reference,
                                                              .ShortName = CheckDetails.Property.ShortName,
-                                                             .UnitName = CheckDetails.Unit.Name,
+                                                             .UnitName = CheckDetails.Unit?.Name,
                                                              .VendorName = If(CD Is Nothing, "", CD("VendorName"))
                                                              }).OrderBy(Function(x) x.ShortName).ThenBy(Function(x) x.VendorName).ThenBy(Function(x) x.TransactionDate).ToList()
 

@@ -17,15 +17,15 @@ Public Class CheckDetailsTests
             f.CbRefresh.PerformClick()
 
             Dim rows = AssertShown(rm, f, 60, -1, -1)
-            Assert.Equal(4, rows.Count)
+            Assert.Equal(5, rows.Count)
             Dim keys = rows.Select(Function(r) $"{r.Cells("ShortName").Value}|{r.Cells("VendorName").Value}|{CDate(r.Cells("TransactionDate").Value):yyyyMMdd}").ToList()
             Assert.Equal(keys.OrderBy(Function(k) k, StringComparer.Ordinal), keys)
-            Assert.Equal("4", f.TxRecords.Text)
+            Assert.Equal("5", f.TxRecords.Text)
 
             f.TsmiCopyAllRows.PerformClick()
             Dim lines = Clipboard.GetText().Split({vbCrLf}, StringSplitOptions.None)
             Assert.Equal("Property" & vbTab & "Vendor" & vbTab & "Date" & vbTab & "Unit" & vbTab & "Check #" & vbTab & "Amount" & vbTab & "Comment", lines(0))
-            Assert.Equal(5, lines.Length)
+            Assert.Equal(6, lines.Length)
             f.DgvCheckDetails.ClearSelection()
             rows(2).Selected = True
             f.TsmiCopySelectedRows.PerformClick()
@@ -75,7 +75,7 @@ Public Class CheckDetailsTests
             Dim d = expected(CInt(r.Cells("CheckDetailID").Value))
             Dim check = find("Checks", "ID", d("CheckID"))
             Assert.Equal({CStr(find("Properties", "PropertyID", d("PropertyID"))("ShortName")), CStr(find("Vendors", "VendorID", check("AccountID"))("Name")),
-                          CStr(find("Units", "UnitID", d("UnitID"))("Name")), CStr(check("Reference")), CDec(d("Amount")).ToString("N2")},
+                          If(CInt(d("UnitID")) = 0, "", CStr(find("Units", "UnitID", d("UnitID"))("Name"))), CStr(check("Reference")), CDec(d("Amount")).ToString("N2")},
                          {"ShortName", "VendorName", "UnitName", "Reference", "Amount"}.Select(Function(c) CStr(r.Cells(c).FormattedValue)))
         Next
         Return rows
