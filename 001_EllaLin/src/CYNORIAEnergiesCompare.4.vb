@@ -15,6 +15,8 @@ Partial Public Class CYNORIAEnergiesCompare
             Dim RMAssetPremiseUDV_IDsForSearch As List(Of Integer) = New List(Of Integer) From {CboRentManagerAssetUDFPremiseID.SelectedValue, CboRentManagerAssetUDFCompare.SelectedValue}
             Dim RMUnitPremiseUDV_IDsForSearch As List(Of Integer) = New List(Of Integer) From {CboRentManagerUnitUDFPremiseID.SelectedValue, CboRentManagerUnitUDFCompare.SelectedValue}
 
+            Dim RMAssetTypeIDsForSearch As List(Of Integer) = DgvAssetTypes.SelectedRows.Cast(Of DataGridViewRow).Select(Function(x) CInt(x.Cells("AssetTypeID").Value)).ToList
+
             Dim RMAssetTask As Task(Of PFDataResponse(Of Asset))
             Dim RMAssetUDVTask As Task(Of PFDataResponse(Of UserDefinedFields.UserDefinedValue))
             Dim RMUnitTask As Task(Of PFDataResponse(Of Units))
@@ -26,7 +28,7 @@ Partial Public Class CYNORIAEnergiesCompare
             Dim RMUnits As New Units
             Dim RMUnitResults As PFDataResponse(Of Units)
 
-            RMAssetTask = Task.Run(Function() RMAssets.GetAssets(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New Asset.GetAssetParms With {.IncludeCurrentAssetLocationHistoryProperty = True}))
+            RMAssetTask = Task.Run(Function() RMAssets.GetAssets(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New Asset.GetAssetParms With {.IncludeCurrentAssetLocationHistoryProperty = True, .AssetTypeIDs = RMAssetTypeIDsForSearch}))
             RMAssetUDVTask = Task.Run(Function() RMAssets.GetUserDefinedValues(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New UserDefinedFields.GetUserDefinedValueParms With {.UserDefinedFieldIDs = RMAssetPremiseUDV_IDsForSearch}))
 
             RMUnitTask = Task.Run(Function() RMUnits.GetUnits(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New Units.UnitFilterParms With {.IncludePropertyInfo = True, .IncludeOccupancyStatusHistoryInfo = True}))

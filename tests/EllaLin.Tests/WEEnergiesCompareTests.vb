@@ -25,8 +25,8 @@ Public Class WEEnergiesCompareTests
         Return String.Join("; ", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(" ", columns.Select(Function(c) r.Cells(c).Value))))
     End Function
 
-    ''' <summary>Opens the compare tool, loads the CSV, maps its columns and the WE UDFs, and compares.</summary>
-    Private Shared Function Compare(rm As StandIn, ParamArray rows As String()) As EllaLin.CYNORIAEnergiesCompare
+    ''' <summary>Opens the compare tool, loads the CSV, maps its columns and the WE UDFs, selects the asset types, and compares.</summary>
+    Private Shared Function Compare(rm As StandIn, assetTypeIDs As Integer(), ParamArray rows As String()) As EllaLin.CYNORIAEnergiesCompare
         Dim main = rm.LogIn()
         Dim form = StandIn.OpenTool(Of EllaLin.CYNORIAEnergiesCompare)(main, main.TsbWEEnergiesCompare)
         Dim fileName = Csv({"Property,Unit,Premise ID,Account Number,Account Status"}.Concat(rows).ToArray())
@@ -43,7 +43,9 @@ Public Class WEEnergiesCompareTests
         form.CboRentManagerAssetUDFCompare.SelectedValue = 32
         form.CboRentManagerUnitUDFPremiseID.SelectedValue = 21
         form.CboRentManagerUnitUDFCompare.SelectedValue = 22
-        form.DgvAssetTypes.Rows(0).Selected = True
+        For Each row As DataGridViewRow In form.DgvAssetTypes.Rows
+            row.Selected = assetTypeIDs.Contains(CInt(row.Cells("AssetTypeID").Value))
+        Next
         form.CbCompare.PerformClick()
         Return form
     End Function
@@ -51,7 +53,7 @@ Public Class WEEnergiesCompareTests
     <Fact>
     Public Sub CompareListsTheChangesThatUpdateWritesAndEmailSends()
         Using rm As New StandIn
-            Dim form = Compare(rm, "MAPLE,101,4400101,WE-1001,A", "MAPLE,102,4400102,WE-1002,A", "MAPLE,103,4400103,WE-1003,A",
+            Dim form = Compare(rm, {1, 2}, "MAPLE,101,4400101,WE-1001,A", "MAPLE,102,4400102,WE-1002,A", "MAPLE,103,4400103,WE-1003,A",
                                "OAK,A1,4400201,WE-2001,A", "OAK,A2,4400202,WE-2002,A", "PINE,1,4400301,WE-3001,A", "PINE,2,4400302,WE-3002,A",
                                "MAPLE,WEAccount#9001,5500100,WE-9001,A", "OAK,WEAccount#9002,5500200,WE-9002,A")
             Assert.Equal("MAPLE 103 Carla Gomez WE-1003 ; OAK A2 Emma Brown WE-2002 WE-2099; OAK WEAccount#9002  WE-9002 WE-9099",
@@ -87,13 +89,13 @@ Public Class WEEnergiesCompareTests
     End Sub
 
     <Fact>
-    Public Sub CompareLeavesOutClosedAccountsAndNonePremisesAndMatchesPropertyRowsToAssets()
+    Public Sub CompareLeavesOutClosedAccountsNonePremisesAndUnselectedAssetTypesAndMatchesPropertyRowsToAssets()
         Using rm As New StandIn
-            Dim form = Compare(rm, "MAPLE,104,4400104,WE-1004,A", "PINE,1,4400301,WE-3999,F",
+            Dim form = Compare(rm, {1}, "MAPLE,104,4400104,WE-1004,A", "PINE,1,4400301,WE-3999,F",
                                "PINE,WEAccount#9003,5500300,WE-9003,A", "OAK,WEAccount#9002,5500200,WE-9099,A")
             Assert.Equal(0, form.DgvDataChanged.Rows.Count)
             Assert.Equal("MAPLE 104; PINE WEAccount#9003", Lines(form.DgvMissingInRM, "WEPropertyShortName", "WEUnitName"))
-            Assert.Equal("MAPLE  5500100; MAPLE 101 4400101; MAPLE 102 4400102; MAPLE 103 4400103; OAK  5500400; OAK A1 4400201; OAK A2 4400202; PINE 1 4400301; PINE 2 4400302",
+            Assert.Equal("MAPLE  5500100; MAPLE 101 4400101; MAPLE 102 4400102; MAPLE 103 4400103; OAK A1 4400201; OAK A2 4400202; PINE 1 4400301; PINE 2 4400302",
                          Lines(form.DgvMissingInWE, "RMPropertyShortName", "RMUnitName", "RMPremiseID"))
         End Using
     End Sub
