@@ -15,6 +15,13 @@ Public Class FProcessingResults
         End With
     End Sub
 
+    ' Under Mono, Rows.Add raises RowsAdded before the values are set and CellValueChanged after
+    ' each of them, so the row is styled again from a fresh style once its values are there.
+    Private Sub DgvProcessingResults_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DgvProcessingResults.CellValueChanged
+        DgvProcessingResults.Rows(e.RowIndex).DefaultCellStyle = New DataGridViewCellStyle
+        DgvProcessingResults_RowsAdded(sender, New DataGridViewRowsAddedEventArgs(e.RowIndex, 1))
+    End Sub
+
     Private Sub CbClose_Click(sender As Object, e As EventArgs) Handles CbClose.Click
         Me.Close()
     End Sub

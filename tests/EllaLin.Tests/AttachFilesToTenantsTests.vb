@@ -41,6 +41,8 @@ Public Class AttachFilesToTenantsTests
             Assert.Contains("Brian Smith (Acct No 1002)", grid.Rows(0).Cells("Item").Value)
             Assert.Equal("Failure", grid.Rows(1).Cells("Result").Value)
             Assert.Equal("Could not get Tenant for Account Number 9999", grid.Rows(1).Cells("Message").Value)
+            Assert.Equal({Color.LightGreen, Color.Empty, Color.Red, Color.White},
+                         grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) {r.DefaultCellStyle.BackColor, r.DefaultCellStyle.ForeColor}))
 
             Dim note = rm.Rows("HistoryNotes").Last()
             Assert.Equal({2, 2, 8}, {CInt(note("ParentID")), CInt(note("HistoryCategoryID")), rm.Rows("HistoryNotes").Count})
