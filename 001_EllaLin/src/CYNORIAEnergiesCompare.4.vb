@@ -9,6 +9,7 @@ Partial Public Class CYNORIAEnergiesCompare
         ' menu items keep their previous state.
         If ValidateCompareInputs() >= 0 Then
             Me.Cursor = Cursors.WaitCursor
+            Try
             ' Each list holds the premise field ID and the compare field ID, so one request per
             ' type returns both kinds of value. The queries below split them again by
             ' UserDefinedFieldID.
@@ -176,17 +177,20 @@ Partial Public Class CYNORIAEnergiesCompare
             ' afterwards, because the unit query leaves TenantName empty.
             Dim TenantResults As PFDataResponse(Of Tenants) = PF_Tenants.GetTenants(EllaLinGlobal.PFSettings.RentManagerRestURL, EllaLinGlobal.PFSecurity.APIToken, New Tenants.GetTenantsParameters With {.TenantIDs = (From x In DataChangedUnits Where x.RMTenantID <> -1 Select x.RMTenantID).ToList})
 
-            ' This is an inner Join, so only changed units whose tenant came back from the lookup
-            ' reach the results. A tenant returned twice would duplicate its unit row.
+            ' This is a Group Join, so changed units whose tenant did not come back from the lookup,
+            ' such as vacant units, keep an empty tenant name. A tenant returned twice would
+            ' duplicate its unit row.
             Dim DataChangedUnitsWithTenantNames = (From cu In DataChangedUnits
-                                                   Join tn In TenantResults.ValueListOrEmpty On cu.RMTenantID Equals tn.TenantID
+                                                   Group Join tnJoin In TenantResults.ValueListOrEmpty On cu.RMTenantID Equals tnJoin.TenantID
+                                                   Into TenantGroup = Group
+                                                   From tn In TenantGroup.DefaultIfEmpty
                                                    Select New DataChangedModel() With {.RMPropertyID = cu.RMPropertyID,
                                                        .RMPropertyShortName = cu.RMPropertyShortName,
                                                        .RMAssetID = -1,
                                                        .RMUnitID = cu.RMUnitID,
                                                        .RMUnitName = cu.RMUnitName,
                                                        .RMTenantID = cu.RMTenantID,
-                                                       .RMTenantName = tn.Name,
+                                                       .RMTenantName = If(tn Is Nothing, String.Empty, tn.Name),
                                                        .LastMoveInDate = cu.LastMoveInDate,
                                                        .LastMoveOutDate = cu.LastMoveOutDate,
                                                        .RMPremiseID = cu.RMPremiseID,
@@ -195,18 +199,18 @@ Partial Public Class CYNORIAEnergiesCompare
                                                        .RMCompareUDVID = cu.RMCompareUDVID,
                                                        .RMCompareValue = cu.RMCompareValue}).ToList
 
-            ' The missing-unit lists match on property and unit name only, without the premise ID.
-            ' A unit that matches by name but has different premise IDs on the two sides therefore
-            ' appears in neither the changed list nor either missing list.
+            ' The missing-unit lists match on property, unit name and premise ID, the same key as
+            ' the unit change join. A unit that matches by name but has different premise IDs on
+            ' the two sides therefore appears in both missing lists.
             Dim WEUnitsNotInRM = (From WEUnitNotInRM In WEUnitsFiltered
-                                  Where Not RMUnitsFiltered.Where(Function(x) x.PropertyShortName = WEUnitNotInRM.PropertyShortName And x.UnitName = WEUnitNotInRM.UnitName).Any
+                                  Where Not RMUnitsFiltered.Where(Function(x) x.PropertyShortName = WEUnitNotInRM.PropertyShortName And x.UnitName = WEUnitNotInRM.UnitName And x.PremiseID = WEUnitNotInRM.PremiseID).Any
                                   Select New WENotInRMModel() With {.WEPropertyShortName = WEUnitNotInRM.PropertyShortName,
                                       .WEUnitName = WEUnitNotInRM.UnitName,
                                       .WEPremiseID = WEUnitNotInRM.PremiseID,
                                       .WECompareValue = WEUnitNotInRM.CompareValue}).ToList
 
             Dim RMUnitsNotInWE = (From RMUnitNotInWE In RMUnitsFiltered
-                                  Where Not WEUnitsFiltered.Where(Function(x) x.PropertyShortName = RMUnitNotInWE.PropertyShortName And x.UnitName = RMUnitNotInWE.UnitName).Any
+                                  Where Not WEUnitsFiltered.Where(Function(x) x.PropertyShortName = RMUnitNotInWE.PropertyShortName And x.UnitName = RMUnitNotInWE.UnitName And x.PremiseID = RMUnitNotInWE.PremiseID).Any
                                   Select New RMNotInWEModel() With {.RMPropertyID = RMUnitNotInWE.PropertyID,
                                       .RMPropertyShortName = RMUnitNotInWE.PropertyShortName,
                                       .RMAssetID = -1,
@@ -247,8 +251,10 @@ Partial Public Class CYNORIAEnergiesCompare
             TsmiUpdateSelectedUDVsInRentManager.Enabled = True
             TsmiEmailSelectedChanges.Enabled = True
 
-            ' The cursor is restored only on this path, after the grids are bound.
-            Me.Cursor = Cursors.Default
+            ' The cursor is restored on every path, including when a fetch or query throws.
+            Finally
+                Me.Cursor = Cursors.Default
+            End Try
         End If
     End Sub
 

@@ -99,4 +99,16 @@ Public Class WEEnergiesCompareTests
                          Lines(form.DgvMissingInWE, "RMPropertyShortName", "RMUnitName", "RMPremiseID"))
         End Using
     End Sub
+
+    ''' <summary>A vacant unit's change is listed without a tenant; a unit whose premise IDs differ is missing on both sides.</summary>
+    <Fact>
+    Public Sub CompareListsVacantUnitsAndUnitsWhosePremiseIDsDiffer()
+        Using rm As New StandIn
+            rm.Rows("OccupancyStatusHistory").RemoveAll(Function(o) CInt(o("UnitID")) = 5)
+            Dim form = Compare(rm, {1}, "OAK,A1,4400201,WE-2999,A", "PINE,2,4400399,WE-3002,A")
+            Assert.Equal("OAK A1  WE-2999 WE-2001", Lines(form.DgvDataChanged, "RMPropertyShortName", "RMUnitName", "RMTenantName", "WECompareValue", "RMCompareValue"))
+            Assert.Equal("PINE 2 4400399", Lines(form.DgvMissingInRM, "WEPropertyShortName", "WEUnitName", "WEPremiseID"))
+            Assert.Contains("PINE 2 4400302", Lines(form.DgvMissingInWE, "RMPropertyShortName", "RMUnitName", "RMPremiseID"))
+        End Using
+    End Sub
 End Class
