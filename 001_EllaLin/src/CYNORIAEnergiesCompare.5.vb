@@ -282,10 +282,12 @@ Partial Public Class CYNORIAEnergiesCompare
         ' Any non-empty text is accepted and passed through unchanged as the recipient list.
         If EnterTextForm.TxText.Text.Length <= 0 Then
             MessageBox.Show($"You did not enter an email address.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            EnterTextForm.Dispose()
             Return 0
         End If
 
         If MessageBox.Show($"You are about to send an email to '{EnterTextForm.TxText.Text}' detailing the differences in the WE Energies column {CboWEEnergiesColumnCompare.Text} compared to the Rent Manager User Defined Fields of '{CboRentManagerAssetUDFCompare.Text}' (for Assets) and '{CboRentManagerUnitUDFCompare.Text}' (for Units).  Are you sure you want to do this?", "Confirmation", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
+            EnterTextForm.Dispose()
             Return 0
         End If
 
@@ -331,6 +333,7 @@ Partial Public Class CYNORIAEnergiesCompare
             .ToAddresses = EnterTextForm.TxText.Text,
             .BodyText = EmailBody
         }.SendEmail(PFSettings.RentManagerRestURL, PFSecurity.APIToken)
+        EnterTextForm.Dispose()
 
         Me.Cursor = Cursors.Default
 
