@@ -68,7 +68,7 @@ Public Class FBankDeposits
                                                                                          EllaLinGlobal.PFSecurity.APIToken,
                                                                                          New RenriBex.Deposits.GetDepositsParms() With {
                                                                                              .FromDate = dDepFrom.AddYears(iYearsOffset),
-                                                                                             .ToDate = dDepTo.AddYears(iYearsOffset),
+                                                                                             .ToDate = If(Not Date.IsLeapYear(dDepTo.Year) AndAlso dDepTo.Month = 2 AndAlso dDepTo.Day = 28 AndAlso Date.IsLeapYear(dDepTo.Year + iYearsOffset), dDepTo.AddYears(iYearsOffset).AddDays(1), dDepTo.AddYears(iYearsOffset)),
                                                                                              .BankIDs = lBankIDs,
                                                                                              .IncludeDepositPayments = False
                                                                                              }

@@ -35,11 +35,12 @@ Public Class BankDepositsTests
     End Sub
 
     ''' <summary>
-    ''' 2/29 gets its own row: after 2/28 of a non-leap year for the leap prior years, and empty
-    ''' for the non-leap prior years of a leap year.
+    ''' 2/29 gets its own row: after 2/28 of a non-leap year for the leap prior years, also when the
+    ''' range ends on 2/28, and empty for the non-leap prior years of a leap year.
     ''' </summary>
     <Theory>
     <InlineData("2025-02-27", "2025-03-01", "2/27,2/28,2/29,3/1,TOTAL", "2025")>
+    <InlineData("2025-02-27", "2025-02-28", "2/27,2/28,2/29,TOTAL", "2025")>
     <InlineData("2024-02-28", "2024-03-01", "2/28,2/29,3/1,TOTAL", "2023")>
     Public Sub ALeapDayHasARowFilledOnlyForLeapYears(from As String, [to] As String, dates As String, emptyYear As String)
         Using rm As New StandIn
@@ -86,7 +87,9 @@ Public Class BankDepositsTests
             Assert.Equal(year.ToString(), table.Columns(y + 1).ColumnName)
             Dim total = table.Rows(table.Rows.Count - 1)
             Assert.Equal("TOTAL", total("Date"))
-            Assert.Equal(sum(dFrom.AddYears(-y), dTo.AddYears(-y)), total(y + 1))
+            ' A range ending on 2/28 of a non-leap year takes in 2/29 of the leap prior years.
+            Dim yearTo = If(Not Date.IsLeapYear(dTo.Year) AndAlso dTo.Month = 2 AndAlso dTo.Day = 28 AndAlso Date.IsLeapYear(year), dTo.AddYears(-y).AddDays(1), dTo.AddYears(-y))
+            Assert.Equal(sum(dFrom.AddYears(-y), yearTo), total(y + 1))
             For Each r As DataRow In table.Rows
                 If r Is total Then Continue For
                 Dim md = CStr(r("Date")).Split("/"c).Select(Function(s) CInt(s)).ToArray()
