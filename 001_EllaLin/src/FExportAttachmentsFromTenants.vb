@@ -110,6 +110,10 @@ Public Class FExportAttachmentsFromTenants
             MessageBox.Show("You must have at least one tenant in your input file.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return -3
         End If
+        If LbHistoryCategories.SelectedItems.Count <= 0 Then
+            MessageBox.Show("You must select at least one history category.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return -4
+        End If
 
         Dim UIHelper = New UIHelper
         If UIHelper.ValidateComboBoxValuesOnForm(Me) <> 0 Then
