@@ -23,9 +23,8 @@ Public Class FUserPrivileges
             Security.CurrentUserID = CInt(DgvUsers.CurrentRow.Cells("UserID").Value)
             Dim oPFDataResponse As PFDataResponse = Security.LoadPrivileges(PFSettings.RentManagerRestURL, PFSecurity.APIToken)
             Me.Cursor = Cursors.Default
-            ' Only a negative return code counts as a load failure here; the save check treats any
-            ' nonzero code as one.
-            If (oPFDataResponse.ReturnCode < 0) Then
+            ' Any nonzero return code counts as a load failure here, as in the save check.
+            If (oPFDataResponse.ReturnCode <> 0) Then
                 MessageBox.Show(oPFDataResponse.ErrorMessage, "Error Loading User Privileges",
                                 MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
@@ -85,6 +84,9 @@ Public Class FUserPrivileges
         Dim oPFDataResponse As PFDataResponse
 
         ' save Info
+        If (DgvUsers.CurrentRow Is Nothing) Then
+            Exit Sub
+        End If
         Me.Cursor = Cursors.WaitCursor
         ' The checkbox states overwrite the UserPrivileges object last loaded, which is then saved
         ' under the selected row's UserID.
