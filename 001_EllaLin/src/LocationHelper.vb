@@ -6,7 +6,7 @@ Public Class LocationHelper
 	''' </summary>
 	Public Function ChangeLocation() As Integer
 
-		Dim f As New FSelectLocation
+		Using f As New FSelectLocation
 
 		If f.ShowDialog <> DialogResult.OK Then
 
@@ -31,6 +31,8 @@ Public Class LocationHelper
 			Return -2 ' Authentication for the new location failed
 
 		End If
+
+		End Using
 
 	End Function
 
