@@ -219,7 +219,7 @@ Public Class UIHelper
 		cbo.DisplayMember = "ColumnName"
 		cbo.ValueMember = "ColumnID"
 
-		Return dt.Rows.Count
+		Return dtColunns.Rows.Count
 
 	End Function
 
@@ -353,7 +353,7 @@ Public Class UIHelper
 
 	Public Function PopulateVendorsDropDown(ByRef Cbo As ComboBox, Optional ByVal AddAllValue As Boolean = False, Optional ByVal ActiveOnly As Boolean = True) As Integer
 
-		Dim dtVendors As DataTable = New Vendor().GetVendors(PFSettings.RentManagerRestURL, PFSecurity.APIToken, False)
+		Dim dtVendors As DataTable = New Vendor().GetVendors(PFSettings.RentManagerRestURL, PFSecurity.APIToken, ActiveOnly)
 
 		' The "(All)" row takes ComboBoxAdditionalIndex so callers can tell it apart from a real
 		' vendor ID.

@@ -12,6 +12,7 @@ Public Class WEEnergiesPaymentTests
             Dim main = rm.LogIn()
             Dim form = StandIn.OpenTool(Of EllaLin.CYNORIAEnergiesPayment)(main, main.TsbWEEnergiesPayment)
             form.TxPaymentLookbackDays.Text = "30"
+            Assert.DoesNotContain("Old Roofing Co", form.cboVendor.Items.Cast(Of DataRowView).Select(Function(v) CStr(v("VendorName"))))
             form.cboVendor.SelectedValue = 1
             Using New Dialogs(WEEnergiesCompareTests.PickFile(csv))
                 form.CbSelectImportFile.PerformClick()
