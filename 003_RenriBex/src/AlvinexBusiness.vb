@@ -16,7 +16,7 @@ Public Class AlvinexBusiness
 		If (PropertyIDs.Count > 0) Then
 			propertyIDString = "PropertyIDs,(" & String.Join(",", PropertyIDs.Select(Function(x) x.PropertyID.ToString()).ToArray()) & ");"
 		End If
-		moduleRoute = "/Reports/45/RunReport?parameters=" & propertyIDString & "StartDate," & StartDate.ToString("M/d/yyyy") & ";EndDate," & EndDate.ToString("M/d/yyyy") & "&GetOptions=" & _RMHelper.GetOptionsReturnTypeAsString(ReturnType)
+		moduleRoute = "/Reports/45/RunReport?parameters=" & propertyIDString & "StartDate," & StartDate.ToString("M/d/yyyy", System.Globalization.CultureInfo.InvariantCulture) & ";EndDate," & EndDate.ToString("M/d/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "&GetOptions=" & _RMHelper.GetOptionsReturnTypeAsString(ReturnType)
 		RMAPIResponse = _RMHelper.GetRentManagerData(RestURL, APIToken, moduleRoute)
 
 		ProcessedResponse.ProcessRMAPIError(RMAPIResponse, False)
@@ -40,7 +40,7 @@ Public Class AlvinexBusiness
 			propertyIDString = "PropertyIDs,(" & String.Join(",", PropertyIDs.Select(Function(x) x.PropertyID.ToString()).ToArray()) & ");"
 		End If
 
-		moduleRoute = "/Reports/67/RunReport?parameters=" & propertyIDString & "AsOfDate," & AsOfDate.ToString("M/d/yyyy") & "&GetOptions=" & _RMHelper.GetOptionsReturnTypeAsString(ReturnType)
+		moduleRoute = "/Reports/67/RunReport?parameters=" & propertyIDString & "AsOfDate," & AsOfDate.ToString("M/d/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "&GetOptions=" & _RMHelper.GetOptionsReturnTypeAsString(ReturnType)
 		RMAPIResponse = _RMHelper.GetRentManagerData(RestURL, APIToken, moduleRoute)
 
 		ProcessedResponse.ProcessRMAPIError(RMAPIResponse, False)
@@ -69,7 +69,7 @@ Public Class AlvinexBusiness
 			glAccountIDs_filterString = "GLAccountIDs,(" & String.Join(",", GLAccountIDs.Select(Function(x) x.ToString()).ToArray()) & ");"
 		End If
 
-		moduleRoute = "/Reports/51/RunReport?parameters=" & propertyIDString & glAccountIDs_filterString & "StartDate," & StartDate.ToString("M/d/yyyy") & ";EndDate," & EndDate.ToString("M/d/yyyy") & ";ZeroAmountExclusion,2;&GetOptions=" & _RMHelper.GetOptionsReturnTypeAsString(ReturnType)
+		moduleRoute = "/Reports/51/RunReport?parameters=" & propertyIDString & glAccountIDs_filterString & "StartDate," & StartDate.ToString("M/d/yyyy", System.Globalization.CultureInfo.InvariantCulture) & ";EndDate," & EndDate.ToString("M/d/yyyy", System.Globalization.CultureInfo.InvariantCulture) & ";ZeroAmountExclusion,2;&GetOptions=" & _RMHelper.GetOptionsReturnTypeAsString(ReturnType)
 		RMAPIResponse = _RMHelper.GetRentManagerData(RestURL, APIToken, moduleRoute)
 
 		ProcessedResponse.ProcessRMAPIError(RMAPIResponse, False)
