@@ -261,7 +261,7 @@ Namespace C2MJob
 
             'OffSet is for paging (C2M default page size is around 120)
             'Note that the "offset" variable is a query parameter passed to C2M
-            Dim QueryParms As String = "?projectName=" & ProjectName
+            Dim QueryParms As String = "?projectName=" & WebUtility.UrlEncode(ProjectName)
 
             ' Same paging rule as the other list calls: an offset without a positive NumberOfJobs
             ' is not sent, so only the service's default page comes back.
@@ -581,6 +581,16 @@ Namespace C2MJob
         End Function
 
         ''' <summary>
+        ''' Returns the client ID from the first five characters of the document's Project value,
+        ''' or Nothing when that value is missing or shorter than five characters.
+        ''' </summary>
+        Private Function ClientIDFromDocument(Hlpr As StringHelper, Document As String) As Integer?
+            Dim ProjectValue As String = Hlpr.GetValueForKey(Document, "Project", ";", "=")
+            If ProjectValue Is Nothing OrElse ProjectValue.Length < 5 Then Return Nothing
+            Return Convert.ToInt32(ProjectValue.Substring(0, 5))
+        End Function
+
+        ''' <summary>
         ''' Fetches C2M jobs, joins them to local client rows by the client ID in the Project value,
         ''' then applies the optional invoiced, mailed and not-canceled filters. ClientID -1 pages
         ''' through every job in the range; any other value fetches one page for that client.
@@ -612,13 +622,13 @@ Namespace C2MJob
             Hlpr = New StringHelper
             ' This is an inner join on a client ID taken from the document's Project value. The
             ' first five characters of that value are converted to a number, so
-            ' "Project=01234-North" gives 1234, which is matched against ClientID. A Project value
-            ' shorter than five characters makes Substring throw, and one that is not numeric
-            ' there makes Convert.ToInt32 throw; either ends the whole query. A job with no
-            ' matching client is dropped from the result.
+            ' "Project=01234-North" gives 1234, which is matched against ClientID. A missing
+            ' Project value or one shorter than five characters gives no key, so that job is
+            ' dropped; one that is not numeric there makes Convert.ToInt32 throw and ends the
+            ' whole query. A job with no matching client is dropped from the result.
             Dim c2mJobsLINQ = From job In c2mDT.AsEnumerable
                               Join client In pfClientsDT.AsEnumerable
-                                  On Convert.ToInt32(Hlpr.GetValueForKey(job.Field(Of String)("document"), "Project", ";", "=").Substring(0, 5)) Equals client.Field(Of Integer)("ClientID")
+                                  On ClientIDFromDocument(Hlpr, job.Field(Of String)("document")) Equals client.Field(Of Integer?)("ClientID")
                               Select New With {.id = job.Field(Of Integer)("id"),
                                                .invoice = job.Field(Of String)("invoice"),
                                                .jobStatus = job.Field(Of String)("jobStatus"),
