@@ -140,6 +140,7 @@ Public Class job
                     C2MJob J
                 Where 1 = 1" _
                 & If(Parms.ApplicationID <> -1, "And J.ApplicationID = " & Parms.ApplicationID.ToString() + " ", String.Empty) _
+                & If(Parms.JobIDs IsNot Nothing AndAlso Parms.JobIDs.Count > 0, "And J.C2MJobID In (" & String.Join(",", Parms.JobIDs) & ") ", String.Empty) _
                 & If(Parms.ClientID <> -1, "And J.ClientID = " & Parms.ClientID.ToString() + " ", String.Empty) _
                 & If(Parms.CreatedOnStartDate <> #12:00:00 AM#, "And DateAdd(hh, " & Parms.TimeZoneOffset & ", J.CreatedOn) >= '" & Parms.CreatedOnStartDate.ToString("yyyy-MM-dd") & "' ", String.Empty) _
                 & If(Parms.CreatedOnEndDate <> Date.MaxValue, "and DateAdd(hh, " & Parms.TimeZoneOffset & ", J.CreatedOn) < '" & DateAdd(DateInterval.Day, 1, Parms.CreatedOnEndDate).ToString("yyyy-MM-dd") & "' ", String.Empty) _
