@@ -216,10 +216,8 @@ Public Class Charge
         If FromDate <> Nothing Or ToDate <> Nothing Then
             Filter = "?filters="
             If FromDate <> Nothing Then
-                ' In a custom format string "/" becomes the current culture's date separator.
-                ' Month and day have no leading zero here, unlike the "yyyy-MM-dd" filters
-                ' elsewhere in this class.
-                Filter &= "TransactionDate,ge," & FromDate.ToString("yyyy/M/d")
+                ' Uses the same "yyyy-MM-dd" format as the other date filters in this class.
+                Filter &= "TransactionDate,ge," & FromDate.ToString("yyyy-MM-dd")
                 ' The ";" is added only when both bounds are set, so the result is
                 ' "?filters=TransactionDate,ge,X;TransactionDate,le,Y", or a single clause with no
                 ' separator.
@@ -229,7 +227,7 @@ Public Class Charge
                 End If
             End If
             If ToDate <> Nothing Then
-                Filter &= "TransactionDate,le," & ToDate.ToString("yyyy/M/d")
+                Filter &= "TransactionDate,le," & ToDate.ToString("yyyy-MM-dd")
             End If
         End If
 
