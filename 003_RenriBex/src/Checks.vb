@@ -113,7 +113,7 @@ Public Class Checks
 
         Dim URL As String = "/Checks/" & CheckID.ToString & "?deleteOptions=DoNotPerformManagementFeeRollback," & DoNotPerformManagementFeeRollback.ToString &
             ";IgnoreHardClose," & IgnoreHardClose.ToString &
-            ";IgnoreManagementFeeRollbackWarning," & IgnoreHardClose.ToString &
+            ";IgnoreCheckReconcileWarning," & IgnoreCheckReconcileWarning.ToString &
             ";IgnoreReconcileWarning," & IgnoreReconcileWarning.ToString
         Dim RMAPIResp As RMAPIResponse = RMAPIHelper.DeleteRentManagerData(RestURL, APIToken, URL)
         PFResp.ProcessRMAPIError(RMAPIResp, False)
