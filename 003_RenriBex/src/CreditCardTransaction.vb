@@ -130,6 +130,7 @@ Public Class CreditCardTransaction
         ' The card IDs are pasted into IN lists below, so they are reduced to numbers before
         ' use.
         PropertyManagementCompanyCreditCardIDs = SafeIDList(PropertyManagementCompanyCreditCardIDs)
+        If String.IsNullOrEmpty(PropertyManagementCompanyCreditCardIDs) Then PropertyManagementCompanyCreditCardIDs = "NULL"
 
         ' Four branches feed one total: check lines and card transaction lines, each split by
         ' IsDebitCreditSwitched. Switched lines are negated, so 100 on a normal line and 30 on
