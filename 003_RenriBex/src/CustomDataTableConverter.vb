@@ -31,6 +31,9 @@ Public Class CustomDataTableConverter
     End Sub
 
     Public Overrides Function ReadJson(ByVal reader As Newtonsoft.Json.JsonReader, ByVal objectType As Type, ByVal existingValue As Object, ByVal serializer As Newtonsoft.Json.JsonSerializer) As Object
+        If reader.TokenType = Newtonsoft.Json.JsonToken.Null Then
+            Return Nothing
+        End If
         Dim json As Newtonsoft.Json.Linq.JArray = Newtonsoft.Json.Linq.JArray.Load(reader)
         Dim schema As Newtonsoft.Json.Linq.JObject = DirectCast(json.First, Newtonsoft.Json.Linq.JObject)
 
