@@ -107,6 +107,7 @@ Public Class Emails
         Dim mail As System.Net.Mail.MailMessage
         mail = New System.Net.Mail.MailMessage()
 
+        Try
         SMTPClient.UseDefaultCredentials = False
 
         SMTPClient.Credentials = New System.Net.NetworkCredential("sales@example.com", "YOUR_SMTP_PASSWORD")
@@ -115,6 +116,7 @@ Public Class Emails
         SMTPClient.Port = 587
         SMTPClient.EnableSsl = True
 
+        mail.Dispose()
         mail = New System.Net.Mail.MailMessage With {
                 .From = New System.Net.Mail.MailAddress(Me.FromAddress),
                 .Subject = Me.Subject,
@@ -127,10 +129,15 @@ Public Class Emails
 
         SMTPClient.Send(mail)
 
+        mail.Dispose()
         mail = Nothing
 
         ' Always 0. A failed send surfaces as an exception from Send.
         Return 0
+        Finally
+            If mail IsNot Nothing Then mail.Dispose()
+            SMTPClient.Dispose()
+        End Try
     End Function
 
 End Class
