@@ -79,22 +79,22 @@ Public Module IEnumerableExtensions
             Dim listLine As New List(Of String)
             Dim groupInRange As New List(Of String)
             ' Starting at minus the separator length makes total equal the joined length. For
-            ' limit 5 with "ab","cd","ef": 2, then 5, then 8, which yields "ab,cd,ef".
+            ' limit 5 with "ab","cd","ef": 2, then 5; 8 would pass it, so "ab,cd" is yielded
+            ' and "ef" starts the next group.
             Dim total As Integer = 0 - separationLength
             For Each element In collection
                 Dim strElement As String = element.ToString()
                 Dim strSize As Integer = strElement.Length + separationLength
-                total += strSize
-                groupInRange.Add(strElement)
-                If total > characterLimit Then
+                If total + strSize > characterLimit AndAlso groupInRange.Count > 0 Then
                     listLine.AsEnumerable()
                     total = 0 - separationLength
                     Yield String.Join(separator, groupInRange)
                     groupInRange = New List(Of String)
                 End If
+                total += strSize
+                groupInRange.Add(strElement)
             Next
-            ' An empty collection, or a last item that closed a group, leaves one empty string
-            ' here.
-            Yield String.Join(separator, groupInRange)
+            ' An empty collection leaves no group here, so nothing more is yielded.
+            If groupInRange.Count > 0 Then Yield String.Join(separator, groupInRange)
         End Function
     End Module
