@@ -115,7 +115,7 @@ Public Class Inspection
             "LEFT OUTER Join Users U ON IP.InspectorID = U.UserID " &
             " INNER Join InspectionStatuses S ON IP.InspectionStatusID = S.InspectionStatusID " &
             " INNER JOIN InspectionTypes T ON IP.InspectionTypeID = T.InspectionTypeID " &
-            "WHERE MPI.MakeReadyActionID In (" & String.Join(",", SafeActionIDs) & ") " &
+            "WHERE MPI.MakeReadyActionID In (" & If(SafeActionIDs.Count > 0, String.Join(",", SafeActionIDs), "NULL") & ") " &
             " And MP.MakeReadyPostID = " & MakeReadyPostID.ToString() & " "
 
         ' A null CompletionDate marks an inspection that is not finished. This clause has to be
