@@ -317,8 +317,8 @@ Public Class Invoice
         ' InvoiceReportEmbeds, so the two strings must be changed together. TrimEnd strips every
         ' trailing comma. Unassociated with IncludeAccountInfo adds an empty part plus ",", and
         ' that leaves no ",," at the end.
-        InvoiceReportFields = "AccountType,BalanceDue,ChargeAmount,DueDate,InvoiceDate,InvoiceID,IsFullyAllocated,PropertyID,AccountID,TotalAmount,SubTotal,ConcurrencyID,TermID,Comment," &
-            (If(Filter.IncludeInvoiceDetails, "InvoiceDetails(InvoiceDetailID,PropertyID,UnitID,InventoryItemID,Comment,UnitCost,Quantity,TotalPrice,ChargeTypeID,LineNumber,TransactionTypeID,TransactionID,AccountID),", String.Empty) &
+        InvoiceReportFields = ("AccountType,BalanceDue,ChargeAmount,DueDate,InvoiceDate,InvoiceID,IsFullyAllocated,PropertyID,AccountID,TotalAmount,SubTotal,ConcurrencyID,TermID,Comment," &
+            If(Filter.IncludeInvoiceDetails, "InvoiceDetails(InvoiceDetailID,PropertyID,UnitID,InventoryItemID,Comment,UnitCost,Quantity,TotalPrice,ChargeTypeID,LineNumber,TransactionTypeID,TransactionID,AccountID),", String.Empty) &
             If(Filter.IncludePropertyInfo, "Property(PropertyID,Name,ShortName),", String.Empty) &
             If(Filter.IncludeAccountInfo, queryAccountOrder & ",", String.Empty)).TrimEnd(","c)
 
@@ -740,6 +740,7 @@ Public Class Invoice
                                                                       }, 203, RentManagerAPIHelper.GetOptionsReturnType.ReturnTypePDFUrl)
                 Dim InstructionsFilename As String = "Alvinex Payment Instructions.pdf"
                 Dim fullPathinstructions As String = IO.Path.Combine(FileStoragePath, InstructionsFilename)
+                IO.File.Delete(fullPathinstructions)
                 If ReportResponse.ReturnCode = PFDataResponse.ReturnCodes.NoError Then
                     Dim MergedLetterURL As String = Replace(ReportResponse.ReturnDataAsString, Chr(34), String.Empty)
                     Dim FileHelper As New FileHelper
