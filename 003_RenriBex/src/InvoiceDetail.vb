@@ -223,8 +223,7 @@ Public Class InvoiceDetail
         Dim sql As String = $"
             DECLARE @JobIDs TABLE (JobID INT Primary Key);
 
-            INSERT INTO @JobIDs (JobID)
-            VALUES {JobIDsCSV};
+            {If(JobIDsCSV.Length > 0, "INSERT INTO @JobIDs (JobID) VALUES " & JobIDsCSV & ";", String.Empty)}
 
             select SMT.SendMailID, 
             SMTI.SendMailTransactionID, SMTI.InvoiceID, SMTI.PropertyID, SMTI.AccountID, SMTI.Comment, SMTI.DueDate, 
