@@ -373,7 +373,7 @@ Public Class Leases
 
         ' When ActiveOnly is False, the MoveOutDate filter is left out and every lease is
         ' returned. The date uses unpadded yyyy/M/d, like the one above.
-        FilterValue = "/Leases?embeds=Property,Tenant,Unit" & (If(ActiveOnly, "&filters=MoveOutDate,gen," & Date.Today.ToString("yyyy/M/d"), String.Empty)) & "&fields=TenantID,PropertyID,UnitID,Tenant.FirstName,Tenant.LastName,Property.ShortName,Unit.Name,LeaseID"
+        FilterValue = "/Leases?embeds=Property,Tenant,Unit" & (If(ActiveOnly, "&filters=MoveOutDate,gen," & Date.Today.ToString("yyyy/M/d", Globalization.CultureInfo.InvariantCulture), String.Empty)) & "&fields=TenantID,PropertyID,UnitID,Tenant.FirstName,Tenant.LastName,Property.ShortName,Unit.Name,LeaseID"
 
         LeaseResponse = APIHelper.GetRentManagerData(RestURL, APIToken, FilterValue)
         PFResponse.ProcessRMAPIError(LeaseResponse, False)
@@ -521,7 +521,7 @@ Public Class Leases
         If Not IsNothing(Filter.UnitTypeIsOtherRentalItem) Then UnitTypeIsOtherRentableItem = "Unit.UnitType.IsOtherRentableItem,eq," & Filter.UnitTypeIsOtherRentalItem.ToString & ";"
 
         Dim TenantStatusFilter As String = String.Empty
-        If Filter.TenantStatuses IsNot Nothing Then TenantStatusFilter = "Tenant.Status,in,(" & String.Join(",", Filter.TenantStatuses.Select(Function(x) x).ToArray) & ");"
+        If Filter.TenantStatuses IsNot Nothing AndAlso Filter.TenantStatuses.Count > 0 Then TenantStatusFilter = "Tenant.Status,in,(" & String.Join(",", Filter.TenantStatuses.Select(Function(x) x).ToArray) & ");"
 
         ' Every piece ends in ";", so TrimEnd strips only the final separator. When no filter is
         ' set, the expression is empty. For example, PropertyIDs {3, 7} alone give
@@ -529,12 +529,12 @@ Public Class Leases
         Dim FilterExpression As String = (CreateDateFilter & ToCreateDateFilter &
                                           FromSignDate & ToSignDate &
                                           TenantIDFilter & LeaseIDFilter &
-                                          UnitTypeIsOtherRentableItem & PropertyIDFilter).TrimEnd(CChar(";"))
+                                          UnitTypeIsOtherRentableItem & PropertyIDFilter & TenantStatusFilter).TrimEnd(CChar(";"))
 
         ' The base fields are always requested. Each Include flag adds a nested field group here
         ' and the matching embed below, so the field list and the embed list stay paired.
-        Dim RMFields As String = "LeaseID,TenantID,UnitID,PropertyID,StartDate,EndDate,MoveInDate,MoveOutDate," &
-                                 (If(Filter.IncludeTenantInfo, "Tenant(FirstName,LastName,Status,TenantDisplayID),", String.Empty) &
+        Dim RMFields As String = ("LeaseID,TenantID,UnitID,PropertyID,StartDate,EndDate,MoveInDate,MoveOutDate," &
+                                 If(Filter.IncludeTenantInfo, "Tenant(FirstName,LastName,Status,TenantDisplayID),", String.Empty) &
                                  If(Filter.IncludeLeaseRenewals, "LeaseRenewals(LeaseRenewalID,SignDate,StartDate,EndDate),", String.Empty) &
                                  If(Filter.IncludeUnitInfo, "Unit(UnitID,Name),", String.Empty) &
                                  If(Filter.IncludePropertyInfo, "Property(PropertyID,Name,ShortName),", String.Empty)).TrimEnd(CChar(","))
@@ -583,7 +583,7 @@ Public Class Leases
         Dim MoveOutDate As String
         Dim PFResponse As New PFDataResponse
 
-        FilterValue = "/Leases?embeds=Property,Tenant,Unit" & "&filters=" & "UnitID,eq," & UnitID.ToString & (If(ActiveOnly, ";MoveOutDate,gen," & Date.Today.ToString("yyyy/M/d"), String.Empty)) & "&fields=LeaseID,MoveOutDate,PropertyID,TenantID,UnitID,Tenant.FirstName,Tenant.LastName,Property.ShortName,Unit.Name"
+        FilterValue = "/Leases?embeds=Property,Tenant,Unit" & "&filters=" & "UnitID,eq," & UnitID.ToString & (If(ActiveOnly, ";MoveOutDate,gen," & Date.Today.ToString("yyyy/M/d", Globalization.CultureInfo.InvariantCulture), String.Empty)) & "&fields=LeaseID,MoveOutDate,PropertyID,TenantID,UnitID,Tenant.FirstName,Tenant.LastName,Property.ShortName,Unit.Name"
 
         LeaseResponse = APIHelper.GetRentManagerData(RestURL, APIToken, FilterValue)
         PFResponse.ProcessRMAPIError(LeaseResponse, False)
