@@ -554,7 +554,7 @@ Public Class Mail
         End If
         ' The name joins the prefix, document name, recipient name and submit time.
         ' ToLocalFileName then replaces any characters not allowed in a file name.
-        Dim pdfFileName As String = ToLocalFileName(AffidavitFileNamePrefix & "-" & C2MDocumentName & "-" & MailToName & "-" & SubmittedDateTime.ToString("yyyyMMddhhmmss") & ".pdf")
+        Dim pdfFileName As String = ToLocalFileName(AffidavitFileNamePrefix & "-" & C2MDocumentName & "-" & MailToName & "-" & SubmittedDateTime.ToString("yyyyMMddHHmmss") & ".pdf")
         Dim pdfFullPath As String = IO.Path.Combine(FileStorageDirectoryPath, pdfFileName)
         Dim clientName As String
         Dim client As New Client
@@ -574,8 +574,7 @@ Public Class Mail
 
 
         'Adds logo
-        Dim logoStream As Stream = Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("RenriBex.Alvinex_Logo.jpg")
-        Using ms As New IO.MemoryStream
+        Using logoStream As Stream = Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("RenriBex.Alvinex_Logo.jpg"), ms As New IO.MemoryStream
             logoStream.CopyTo(ms)
             ' The logo is copied into a byte array because ImageDataFactory.Create is given bytes
             ' here.
@@ -663,7 +662,7 @@ Public Class Mail
         If Not IO.Directory.Exists(FileStorageDirectoryPath) Then
             IO.Directory.CreateDirectory(FileStorageDirectoryPath)
         End If
-        Dim pdfFileName As String = "Affidavit-" & "Blah" & ".pdf"
+        Dim pdfFileName As String = "Affidavit-" & JobID.ToString() & ".pdf"
         Dim pdfFullPath As String = IO.Path.Combine(FileStorageDirectoryPath, pdfFileName)
         Dim pdfWriter As New PdfWriter(pdfFullPath)
         Dim pdfDoc As New PdfDocument(pdfWriter)
@@ -673,8 +672,7 @@ Public Class Mail
         Dim document As New Document(pdfDoc)
 
         'Adds logo
-        Dim logoStream As Stream = Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("RenriBex.Alvinex_LanviVia_Logo_RGB_medres.png")
-        Using ms As New IO.MemoryStream
+        Using logoStream As Stream = Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("RenriBex.Alvinex_LanviVia_Logo_RGB_medres.png"), ms As New IO.MemoryStream
             logoStream.CopyTo(ms)
             Dim img As ImageData = ImageDataFactory.Create(ms.ToArray())
             Dim logo As New iText.Layout.Element.Image(img)
