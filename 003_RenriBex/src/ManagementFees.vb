@@ -95,12 +95,21 @@ Public Class ManagementFees
         Dim RestAPIHelper As New RenriBex.RentManagerAPIHelper()
         Dim Response As New RenriBex.PFDataResponse
 
-        ' The ID is appended to the path as the resource key, e.g. 12 gives
-        ' "/PropertyManagementFeeSetup/12".
-        Dim Endpoint = "/PropertyManagementFeeSetup/" & PropertyID.ToString
-        Dim RMAPIResponse As RMAPIResponse = RestAPIHelper.DeleteRentManagerData(RestURL, APIToken, Endpoint)
+        ' The setups for the property are listed first; each setup ID is then appended to the path
+        ' as the resource key, e.g. 12 gives "/PropertyManagementFeeSetup/12".
+        Dim Endpoint = "/PropertyManagementFeeSetup?filters=PropertyID," & "eq," & PropertyID.ToString
+        Dim RMAPIResponse As RMAPIResponse = RestAPIHelper.GetRentManagerData(RestURL, APIToken, Endpoint)
 
         Response.ProcessRMAPIError(RMAPIResponse, False)
+
+        If Response.ReturnCode = 0 And Not String.IsNullOrEmpty(RMAPIResponse.ReturnData) Then
+            For Each o As JObject In JArray.Parse(RMAPIResponse.ReturnData)
+                Endpoint = "/PropertyManagementFeeSetup/" & o("PropertyManagementFeeSetupID").ToString
+                RMAPIResponse = RestAPIHelper.DeleteRentManagerData(RestURL, APIToken, Endpoint)
+                Response.ProcessRMAPIError(RMAPIResponse, False)
+                If Response.ReturnCode <> 0 Then Exit For
+            Next
+        End If
 
         Return Response
     End Function
