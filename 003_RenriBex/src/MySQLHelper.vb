@@ -14,13 +14,15 @@ Public Class MySQLHelper
     ''' kept. A failure surfaces as an exception from Open or ExecuteNonQuery.
     ''' </summary>
     Public Function ExecuteSQLStatement(ConnectionString As String, strSQL As String) As Integer
-        Dim Connection As MySqlConnection = GetConnection(ConnectionString)
+        Using Connection As MySqlConnection = GetConnection(ConnectionString)
 
-        Connection.Open()
-        Dim Command As MySqlCommand = Connection.CreateCommand()
-        Command.CommandText = strSQL
-        Command.ExecuteNonQuery()
-        Connection.Close()
+            Connection.Open()
+            Using Command As MySqlCommand = Connection.CreateCommand()
+                Command.CommandText = strSQL
+                Command.ExecuteNonQuery()
+            End Using
+            Connection.Close()
+        End Using
 
         Dim ReturnVal As Integer = 0
 
