@@ -385,11 +385,11 @@ Public Class Payment
 
                 'Only contacts with an email address AND with permissions to Receive Payment Summary are listed in the TO field.
                 VarToEmails = String.Join(";", Contacts.ValueList.SelectMany(Function(udf) udf.UserDefinedValues,
-                                                                                 Function(EachContact, contactudf) New With {Key .Contact = EachContact, Key .UDF = contactudf}).Where(Function(w) w.UDF.UserDefinedFieldID = Parms.ContactPermissionsUDFID And w.UDF.Value.Contains("Receives Payment Summary") And w.Contact.Email.Length > 0).Select(Function(s) s.Contact.Email).ToArray)
+                                                                                 Function(EachContact, contactudf) New With {Key .Contact = EachContact, Key .UDF = contactudf}).Where(Function(w) w.UDF.UserDefinedFieldID = Parms.ContactPermissionsUDFID AndAlso w.UDF.Value IsNot Nothing AndAlso w.UDF.Value.Contains("Receives Payment Summary") AndAlso Not String.IsNullOrEmpty(w.Contact.Email)).Select(Function(s) s.Contact.Email).ToArray)
 
                 'Force a delimeter of a comma within the names text.
                 FirstNamesList = String.Join(", ", Contacts.ValueList.SelectMany(Function(udf) udf.UserDefinedValues,
-                                                                                 Function(EachContact, contactudf) New With {Key .Contact = EachContact, Key .UDF = contactudf}).Where(Function(w) w.UDF.UserDefinedFieldID = Parms.ContactPermissionsUDFID And w.UDF.Value.Contains("Receives Payment Summary") And w.Contact.Email.Length > 0).Select(Function(s) s.Contact.FirstName).ToArray)
+                                                                                 Function(EachContact, contactudf) New With {Key .Contact = EachContact, Key .UDF = contactudf}).Where(Function(w) w.UDF.UserDefinedFieldID = Parms.ContactPermissionsUDFID AndAlso w.UDF.Value IsNot Nothing AndAlso w.UDF.Value.Contains("Receives Payment Summary") AndAlso Not String.IsNullOrEmpty(w.Contact.Email)).Select(Function(s) s.Contact.FirstName).ToArray)
 
                 ' An empty To list skips this payment and records -1003, so no email is sent.
                 If String.IsNullOrEmpty(VarToEmails) Then
@@ -458,7 +458,7 @@ Public Class Payment
                 ' A single-line invoice with no comment of its own shows its charge's comment, or
                 ' else the charge type description. That charge must be in ListOfCharges, or First
                 ' throws.
-                If EachInvoice.Comment.Length <= 0 And EachInvoice.InvoiceDetails.Count = 1 Then
+                If String.IsNullOrEmpty(EachInvoice.Comment) And EachInvoice.InvoiceDetails.Count = 1 Then
                     Dim InvoiceCharge As Charge = ListOfCharges.ValueListOrEmpty.Where(Function(x) x.ChargeID = EachInvoice.InvoiceDetails.First.TransactionID).First
                     sbInvoiceChargeComment = If(Not String.IsNullOrEmpty(InvoiceCharge.Comment), InvoiceCharge.Comment, If(Not String.IsNullOrEmpty(InvoiceCharge.ChargeType.Description), InvoiceCharge.ChargeType.Description, String.Empty))
                 Else
