@@ -329,6 +329,7 @@ Public Class Properties
                 ' other addresses are dropped. The column "Address.IsPrimary" receives that same
                 ' flag.
                 myPrimaryAddress = myAddressList.FirstOrDefault(Function(x) x("IsPrimary") = True.ToString())
+                If myPrimaryAddress IsNot Nothing Then
                 myNewRow("AddressID") = myPrimaryAddress("AddressID")
                 myNewRow("AddressTypeID") = myPrimaryAddress("AddressTypeID")
                 myNewRow("Address") = myPrimaryAddress("Address")
@@ -337,6 +338,7 @@ Public Class Properties
                 myNewRow("State") = myPrimaryAddress("State")
                 myNewRow("PostalCode") = myPrimaryAddress("PostalCode")
                 myNewRow("Address.IsPrimary") = myPrimaryAddress("IsPrimary")
+                End If
             End If
 
             If GetPrimaryPhoneNumber Then
@@ -347,12 +349,14 @@ Public Class Properties
                 ' Only the first phone number whose IsPrimary reads as True is copied; other
                 ' numbers are dropped.
                 myPrimaryPhoneNumber = myPhoneNumberList.FirstOrDefault(Function(x) x("IsPrimary") = True.ToString())
+                If myPrimaryPhoneNumber IsNot Nothing Then
                 myNewRow("PhoneNumberID") = myPrimaryPhoneNumber("PhoneNumberID")
                 myNewRow("PhoneNumberTypeID") = myPrimaryPhoneNumber("PhoneNumberTypeID")
                 myNewRow("PhoneNumber") = myPrimaryPhoneNumber("PhoneNumber")
                 myNewRow("Extension") = myPrimaryPhoneNumber("Extension")
                 myNewRow("StrippedPhoneNumber") = myPrimaryPhoneNumber("StrippedPhoneNumber")
                 myNewRow("PhoneNumber.IsPrimary") = myPrimaryPhoneNumber("IsPrimary")
+                End If
             End If
 
             mydtProperty.Rows.Add(myNewRow)
