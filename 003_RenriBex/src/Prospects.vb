@@ -516,11 +516,11 @@ Public Class Prospects
 		' Each Include flag adds a group to Fields and the matching name to Embeds (below), so
 		' the two lists must change together. TrimEnd removes the trailing comma left when the
 		' later flags are off.
-		Dim IncludeFields = "ProspectID,ProspectDisplayID,CurrentProspectStageID,EntityType,Name,FirstName,LastName,PropertyID,ProspectLostReasonID,ProspectStatus,ExpectedLeaseStart,ExpectedLeaseEnd,ProspectColorID,LeasingAgentID,LeadSourceID,Comment," &
+		Dim IncludeFields = ("ProspectID,ProspectDisplayID,CurrentProspectStageID,EntityType,Name,FirstName,LastName,PropertyID,ProspectLostReasonID,ProspectStatus,ExpectedLeaseStart,ExpectedLeaseEnd,ProspectColorID,LeasingAgentID,LeadSourceID,Comment," &
 						   (If(Filter.IncludeProspectStageHistory = True, "ProspectStageHistory(ProspectStageHistoryID,ProspectStageID,FromDate,ToDate,CreateDate),", String.Empty) &
 						   If(Filter.IncludePropertyInfo = True, "Property(PropertyID,Name,ShortName),", String.Empty) &
 						   If(Filter.IncludeAddresses = True, "Addresses(AddressID,AddressTypeID,Address,Street,City,State,PostalCode,IsPrimary),", String.Empty) &
-						   If(Filter.IncludeCurrentProspectStage = True, "CurrentProspectStage(ProspectStageID,Name,Description,IsActive,SortOrder)", String.Empty)).TrimEnd(",")
+						   If(Filter.IncludeCurrentProspectStage = True, "CurrentProspectStage(ProspectStageID,Name,Description,IsActive,SortOrder)", String.Empty)).TrimEnd(",")).TrimEnd(",")
 		Dim Embeds = (If(Filter.IncludeProspectStageHistory = True, "ProspectStageHistory,", String.Empty) &
 					 If(Filter.IncludePropertyInfo = True, "Property,", String.Empty) &
 					 If(Filter.IncludeAddresses = True, "Addresses,", String.Empty) &
@@ -563,7 +563,7 @@ Public Class Prospects
 
 		' The embeds only name the child lists that hold items, so the service is told to save
 		' just those parts of the serialized prospect.
-		If Me.UserDefinedValues.Count + Me.History.Count + Me.Contacts.Count + Me.Addresses.Count > 0 Then
+		If Me.UserDefinedValues.Count + Me.History.Count + Me.HistoryNotes.Count + Me.HistoryCalls.Count + Me.HistoryVisits.Count + Me.HistoryEmails.Count + Me.Contacts.Count + Me.Addresses.Count > 0 Then
 			EndPoint &= "&embeds="
 			If Me.Addresses.Count > 0 Then
 				EndPoint &= "Addresses,"
