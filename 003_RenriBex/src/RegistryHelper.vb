@@ -14,25 +14,27 @@ Public Class RegistryHelper
     ''' <returns>Returns empty string when item doesn't exist, else item value</returns>
     ''' <remarks>Use microsoft.win32.registryhive</remarks>
     Public Function GetValue(Hive As RegistryHive, Key As String, Item As String) As String
-        Dim RegKey As RegistryKey = GetRegKey(Hive)
-        If RegKey Is Nothing Then
-            Return String.Empty
-        End If
+        Using RegKey As RegistryKey = GetRegKey(Hive)
+            If RegKey Is Nothing Then
+                Return String.Empty
+            End If
 
-        ' Opened read-only. A missing key returns Nothing, which is treated the same as a missing
-        ' item.
-        Dim SubKeyValue As RegistryKey = RegKey.OpenSubKey(Key)
-        If SubKeyValue Is Nothing Then
-            Return String.Empty
-        End If
-        Dim Result As Object = SubKeyValue.GetValue(Item)
-        If Result Is Nothing Then
-            Return String.Empty
-        Else
-            ' Non-string values are converted to text, so a DWORD comes back as its decimal
-            ' digits.
-            Return Result.ToString
-        End If
+            ' Opened read-only. A missing key returns Nothing, which is treated the same as a missing
+            ' item.
+            Using SubKeyValue As RegistryKey = RegKey.OpenSubKey(Key)
+                If SubKeyValue Is Nothing Then
+                    Return String.Empty
+                End If
+                Dim Result As Object = SubKeyValue.GetValue(Item)
+                If Result Is Nothing Then
+                    Return String.Empty
+                Else
+                    ' Non-string values are converted to text, so a DWORD comes back as its decimal
+                    ' digits.
+                    Return Result.ToString
+                End If
+            End Using
+        End Using
     End Function
 
     ''' <summary>
@@ -46,7 +48,11 @@ Public Class RegistryHelper
     Public Sub SetValue(Hive As RegistryHive, Key As String, Item As String, Value As String)
         ' CreateSubKey opens the key if it exists or creates it, writable. The value is always
         ' stored as a string.
-        GetRegKey(Hive).CreateSubKey(Key, True).SetValue(Item, Value)
+        Using RegKey As RegistryKey = GetRegKey(Hive)
+            Using SubKey As RegistryKey = RegKey.CreateSubKey(Key, True)
+                SubKey.SetValue(Item, Value)
+            End Using
+        End Using
     End Sub
 
     Private Function GetRegKey(Hive As RegistryHive) As RegistryKey
@@ -62,9 +68,9 @@ Public Class RegistryHelper
             End If
         Else
             If Environment.Is64BitOperatingSystem Then
-                Return RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry64)
+                Return RegistryKey.OpenBaseKey(Hive, RegistryView.Registry64)
             Else
-                Return RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry32)
+                Return RegistryKey.OpenBaseKey(Hive, RegistryView.Registry32)
             End If
         End If
     End Function
