@@ -301,7 +301,9 @@ Public Class RentManagerAPIHelper
         request.ContentLength = formData.Length
         ' The body must be fully written before GetResponse is called, and its length must
         ' match ContentLength.
-        request.GetRequestStream.Write(formData, 0, formData.Length)
+        Using requestStream As IO.Stream = request.GetRequestStream()
+            requestStream.Write(formData, 0, formData.Length)
+        End Using
 
         Try
             Response = request.GetResponse
@@ -437,13 +439,15 @@ Public Class RentManagerAPIHelper
             'remove the local temp document
             System.IO.File.Delete(LocalFilePath)
 
-            ResponseStream = Response.GetResponseStream()
-            ResponseReader = New System.IO.StreamReader(ResponseStream)
-            strResult = ResponseReader.ReadToEnd
+            If Response IsNot Nothing Then
+                ResponseStream = Response.GetResponseStream()
+                ResponseReader = New System.IO.StreamReader(ResponseStream)
+                strResult = ResponseReader.ReadToEnd
 
-            returnData.HttpStatus = Response.StatusCode
-            returnData.ReturnData = strResult
-            Response.Close()
+                returnData.HttpStatus = Response.StatusCode
+                returnData.ReturnData = strResult
+                Response.Close()
+            End If
 
         Else
             'error occured attempting to get the file from FileURL place in RM12.....  handle the failure
@@ -521,10 +525,12 @@ Public Class RentManagerAPIHelper
             Response = ex.Response
         End Try
 
-        strResult = New System.IO.StreamReader(Response.GetResponseStream()).ReadToEnd
-        returnData.HttpStatus = Response.StatusCode
-        returnData.ReturnData = strResult
-        Response.Close()
+        If Response IsNot Nothing Then
+            strResult = New System.IO.StreamReader(Response.GetResponseStream()).ReadToEnd
+            returnData.HttpStatus = Response.StatusCode
+            returnData.ReturnData = strResult
+            Response.Close()
+        End If
 
         Return returnData
 
@@ -577,6 +583,8 @@ Public Class RentManagerAPIHelper
                 returnPassword = strResult.Trim(""""c)
             End If
 
+            Response.Close()
+        ElseIf Not IsNothing(Response) Then
             Response.Close()
         End If
         Return returnPassword
@@ -695,6 +703,7 @@ Public Class RentManagerAPIHelper
         Next
 
         request.Method = PostMethod
+        request.ContentType = "application/x-www-form-urlencoded"
 
         Call SplitApiToken(APIToken).PopulateWebRequestHeader(request)
 
@@ -872,7 +881,9 @@ Public Class RentManagerAPIHelper
             Using client As New WebClient()
                 Dim token As SplitToken = SplitApiToken(APIToken)
                 token.PopulateWebClientHeader(client)
-                client.OpenRead(FileURL).CopyTo(outMemStream)
+                Using downloadStream As IO.Stream = client.OpenRead(FileURL)
+                    downloadStream.CopyTo(outMemStream)
+                End Using
             End Using
             returnData.ReturnCode = 0
         Catch ex As WebException
@@ -881,7 +892,10 @@ Public Class RentManagerAPIHelper
             returnData.ReturnCode = ex.HResult
             returnData.ErrorMessage = ex.Message
             Dim errorResponse As HttpWebResponse = ex.Response
-            If errorResponse IsNot Nothing Then returnData.HttpStatus = errorResponse.StatusCode
+            If errorResponse IsNot Nothing Then
+                returnData.HttpStatus = errorResponse.StatusCode
+                errorResponse.Close()
+            End If
         End Try
 
         Return returnData
@@ -918,8 +932,12 @@ Public Class RentManagerAPIHelper
                     returnData.HttpStatus = errorResponse.StatusCode
                     ' The server's error body replaces the exception message, since it usually
                     ' says more.
-                    Dim errorBody As String = New IO.StreamReader(errorResponse.GetResponseStream()).ReadToEnd()
+                    Dim errorBody As String
+                    Using errorReader As New IO.StreamReader(errorResponse.GetResponseStream())
+                        errorBody = errorReader.ReadToEnd()
+                    End Using
                     returnData.ErrorMessage = errorBody
+                    errorResponse.Close()
                 End If
 
                 ' This is a diagnostic only. It writes and deletes a GUID-named file to log
@@ -954,19 +972,21 @@ Public Class RentManagerAPIHelper
     End Function
 
     Public Async Function AuthorizeUserAsync(RestURL As String, uam As RentManagerUserAuthorizationModel) As Task(Of String)
-        Dim client As New HttpClient() With {.BaseAddress = New Uri(RestURL)}
-        client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue(JsonHeaderValue))
-
-        ' The leading "/" in AuthenticationRequestUri resolves against the host root of
-        ' BaseAddress, just as in AuthorizeUser.
-        Dim response As HttpResponseMessage = Await client.PostAsJsonAsync(AuthenticationRequestUri, uam)
         Dim result As String
-        ' IsSuccessStatusCode accepts any 2xx status, whereas AuthorizeUser accepts only 200.
-        If response.IsSuccessStatusCode Then
-            result = response.Content.ReadAsStringAsync().Result.Trim(""""c)
-        Else
-            result = String.Empty
-        End If
+        Using client As New HttpClient() With {.BaseAddress = New Uri(RestURL)}
+            client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue(JsonHeaderValue))
+
+            ' The leading "/" in AuthenticationRequestUri resolves against the host root of
+            ' BaseAddress, just as in AuthorizeUser.
+            Using response As HttpResponseMessage = Await client.PostAsJsonAsync(AuthenticationRequestUri, uam)
+                ' IsSuccessStatusCode accepts any 2xx status, whereas AuthorizeUser accepts only 200.
+                If response.IsSuccessStatusCode Then
+                    result = response.Content.ReadAsStringAsync().Result.Trim(""""c)
+                Else
+                    result = String.Empty
+                End If
+            End Using
+        End Using
         Return result
     End Function
 
