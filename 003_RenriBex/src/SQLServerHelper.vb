@@ -11,12 +11,13 @@ Public Class SQLServerHelper
     ''' Always returns 0. The affected row count from ExecuteNonQuery is not passed on.
     ''' </summary>
     Public Function ExecuteSQLStatement(ConnectionString As String, strSQL As String) As Integer
-        Dim cnn As SqlConnection = GetConnection(ConnectionString)
-        cnn.Open()
-        Dim command As SqlCommand = cnn.CreateCommand
-        command.CommandText = strSQL
-        command.ExecuteNonQuery()
-        cnn.Close()
+        Using cnn As SqlConnection = GetConnection(ConnectionString)
+            cnn.Open()
+            Dim command As SqlCommand = cnn.CreateCommand
+            command.CommandText = strSQL
+            command.ExecuteNonQuery()
+            cnn.Close()
+        End Using
         Return 0
     End Function
 
@@ -62,7 +63,7 @@ Public Class SQLServerHelper
         cnn.Open()
         Dim command As SqlCommand = cnn.CreateCommand
         command.CommandText = strSQl
-        Return command.ExecuteReader()
+        Return command.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
     Public Function GetDataTable(ConnectionString As String, strSQL As String) As DataTable
         Dim dt As New DataTable("Table")
@@ -106,11 +107,14 @@ Public Class SQLServerHelper
     ''' </summary>
     Public Function BulkCopy(ConnectionString As String, dt As DataTable, DestinationTable As String) As Integer
         Dim cnn As SqlConnection = GetConnection(ConnectionString)
-        Dim bcp As New SqlBulkCopy(cnn)
-        cnn.Open()
-        bcp.DestinationTableName = DestinationTable
-        bcp.WriteToServer(dt)
-        cnn.Close()
+        Using cnn
+            Using bcp As New SqlBulkCopy(cnn)
+                cnn.Open()
+                bcp.DestinationTableName = DestinationTable
+                bcp.WriteToServer(dt)
+                cnn.Close()
+            End Using
+        End Using
         cnn = Nothing
         Return 0
     End Function
@@ -137,7 +141,7 @@ Public Class SQLServerHelper
             FileLocation = physical_name,
             TotalSize = size/128.0,
             AvailableFreeSpace = coalesce(size/128.0 - CAST(FILEPROPERTY(name, 'SpaceUsed') AS INT)/128.0, 0),
-            Growth = growth/128.0,
+            Growth = CASE WHEN is_percent_growth = 1 THEN growth ELSE growth/128.0 END,
             IsPercentGrowth = is_percent_growth,
             FileType = type_desc
             From sys.database_files"
