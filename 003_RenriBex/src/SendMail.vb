@@ -349,7 +349,7 @@ Public Class SendMail
         ' No TimeZoneOffset is passed, so the date bounds apply to the stored CreatedOn, while
         ' times in the body are shown in Eastern time. MailBatches is a deferred query over
         ' the loaded table and runs again for each Count and for the loop.
-        Dim MailBatches = GetSendMails(BridgeParms, New GetSendMailFilterParms With {.ClientID = Parms.ClientID, .CreatedOnStartDate = Parms.StartDate, .CreatedOnEndDate = Parms.EndDate}).AsEnumerable.Where(Function(x) x.Field(Of Integer)("MailingSuccessCount") > 0)
+        Dim MailBatches = GetSendMails(BridgeParms, New GetSendMailFilterParms With {.ClientID = Parms.ClientID, .CreatedOnStartDate = Parms.StartDate, .CreatedOnEndDate = If(Parms.EndDate < Parms.StartDate, Parms.StartDate, Parms.EndDate)}).AsEnumerable.Where(Function(x) x.Field(Of Integer)("MailingSuccessCount") > 0)
         If MailBatches.Count <= 0 Then
             Return MailBatches.Count
         End If
