@@ -454,11 +454,13 @@ Public Class SendMailTransaction
                 Me.AccountType = Bill.AccountType
                 Me.Amount = Bill.Amount
                 Me.Comment = Bill.Comment
+                Me.DefaultBankOption = Bill.DefaultBankOption
                 Me.DueDate = Bill.DueDate
                 ' Bill.ID is the value written to the BillID column.
                 Me.ID = Bill.ID
                 Me.PayMethod = Bill.PayMethod
                 Me.PostDate = Bill.PostDate
+                Me.Reference = Bill.Reference
                 Me.TermID = Bill.TermID
                 Me.TransactionDate = Bill.TransactionDate
 
