@@ -265,12 +265,12 @@ Public Class ServiceManager
         strSQL = GetServiceIssueListSelectClause(ServiceIssueUDFIDReviewedDate, ServiceIssueUDFIDType)
         strSQL &= ", COALESCE((SELECT UDV.UDFValue From UserDefinedValues UDV Where UDV.EntityKeyID = EP.EntityID And UDV.UserDefinedFieldID = " & PropertyUDFIDMaintenanceZone.ToString & "),'') AS Zone "
         strSQL &= GetServiceIssueListFromClause()
-        ' Only -1 leaves out the status condition.
-        If StatusID <> -1 Then
+        ' -1 or -2 leaves out the status condition.
+        If StatusID <> -1 AndAlso StatusID <> -2 Then
             strSQL2 &= "And I.ServiceManagerStatusID = " & StatusID & " "
         End If
 
-        If AssignedUserID <> -1 Then
+        If AssignedUserID <> -1 AndAlso AssignedUserID <> -2 Then
             strSQL2 &= "And I.AssignedToUserID = " & AssignedUserID & " "
         End If
 
@@ -380,7 +380,7 @@ Public Class ServiceManager
         Dim Value As String
         Dim response As New PFDataResponse
 
-        If IsDate(ReviewedDate) Then
+        If ReviewedDate <> Nothing Then
             ' The value is stored as text in the current culture's date and time format.
             Value = ReviewedDate.ToString
         Else
