@@ -119,7 +119,7 @@ Public Class ServiceManagerTechTimes
         " And Date(TT.CheckOutTime) <= '" & ToDate.ToString("yyyy-MM-dd") & "'" & _
         " And I.ServiceManagerCategoryID = " & MaintenanceSupervisionCategoryID.ToString() & _
         " And UDV.UserDefinedFieldID = " & VendorPayRateUDFID.ToString() & _
-        " GROUP BY U.UserName, I.Title "
+        " GROUP BY U.UserName, I.ServiceManagerIssueID, I.Title "
 
         ReturnTable = HelpObj.GetDataTable(ConnectionString, SQL)
 
@@ -255,7 +255,7 @@ Public Class ServiceManagerTechTimes
         SQL = "SELECT OC.OwnerID," &
         " A.NAME AS Owner," &
         " sum(OC.Percentage / 100 * TT.Hours) AS Hours," &
-        " SUM(Cast(TT.Hours * UDV2.UDFValue as Decimal(7,2))) AS VendorPaid," &
+        " SUM(Cast(OC.Percentage / 100 * TT.Hours * UDV2.UDFValue as Decimal(7,2))) AS VendorPaid," &
         " Cast(SUM(OC.Percentage / 100 * TT.Hours * (UDV.UDFValue - UDV2.UDFValue)) as Decimal(7,2)) As PMPay" &
         " From ServiceManagerTechTimes TT" &
         " INNER Join ServiceManagerIssues I ON TT.ServiceManagerIssueID = I.ServiceManagerIssueID" &
