@@ -68,7 +68,7 @@ Partial Public Class Tenants
         Dim objTenantsWB As JArray
         Dim objLeases As JArray
         Dim objCharges As JArray = Nothing
-        Dim objTNTUDFs As JArray = Nothing
+        Dim objTNTUDFs As JArray = New JArray
         'make sure we got at least properties, tenants, and leases
         If Not String.IsNullOrEmpty(objPOCResponse.ReturnDataAsJSON) Then
             objPROs = JArray.Parse(objPOCResponse.ReturnDataAsJSON)
@@ -161,23 +161,23 @@ Partial Public Class Tenants
                     'add delinquency status
                     row.Item("DelinquencyStatus") = DelinquencyStatus("Value")
                 End If
-                If Not IsNothing(PaymentAgreementAmount) AndAlso Not IsNothing(PaymentAgreementAmount("Value")) Then
+                If Not IsNothing(PaymentAgreementAmount) AndAlso Not IsNothing(PaymentAgreementAmount("Value")) AndAlso PaymentAgreementAmount("Value").Type <> JTokenType.Null Then
                     'add payment agreement amount
                     row.Item("PaymentAgreementAmount") = PaymentAgreementAmount("Value")
                 End If
-                If Not IsNothing(PaymentAgreementDate) AndAlso Not IsNothing(PaymentAgreementDate("Value")) Then
+                If Not IsNothing(PaymentAgreementDate) AndAlso Not IsNothing(PaymentAgreementDate("Value")) AndAlso PaymentAgreementDate("Value").Type <> JTokenType.Null Then
                     'add payment agreement date
                     row.Item("PaymentAgreementDate") = PaymentAgreementDate("Value")
                 End If
-                If Not IsNothing(DispatchedDate) AndAlso Not IsNothing(DispatchedDate("Value")) Then
+                If Not IsNothing(DispatchedDate) AndAlso Not IsNothing(DispatchedDate("Value")) AndAlso DispatchedDate("Value").Type <> JTokenType.Null Then
                     'add dispatched date
                     row.Item("DispatchedDate") = DispatchedDate("Value")
                 End If
-                If Not IsNothing(DeliveredDate) AndAlso Not IsNothing(DeliveredDate("Value")) Then
+                If Not IsNothing(DeliveredDate) AndAlso Not IsNothing(DeliveredDate("Value")) AndAlso DeliveredDate("Value").Type <> JTokenType.Null Then
                     'add delivered date
                     row.Item("DeliveredDate") = DeliveredDate("Value")
                 End If
-                If Not IsNothing(AttorneyDate) AndAlso Not IsNothing(AttorneyDate("Value")) Then
+                If Not IsNothing(AttorneyDate) AndAlso Not IsNothing(AttorneyDate("Value")) AndAlso AttorneyDate("Value").Type <> JTokenType.Null Then
                     'add sent to attorney date
                     row.Item("SentToAttorneyDate") = AttorneyDate("Value")
                 End If
