@@ -106,7 +106,7 @@ Partial Public Class Tenants
               "And AD.EntityTypeID = 1 " & _
               "And (Select COUNT(*) From Leases L Where L.CustomerID = A.AccountID And (L.MoveOutDate Is NULL Or L.MoveOutDate >= '" & Format(AsOfDate, "yyyy-MM-dd") & "')) > 0 " & _
               "GROUP BY A.AccountID " & _
-              "HAVING " & BalanceField & " >= " & DelinquentThreshold.ToString & " " & _
+              "HAVING " & BalanceField & " >= " & DelinquentThreshold.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & _
               "ORDER BY 2, 1, 3 "
 
         Return T.GetDataTable(ConnectionString, Sql)
@@ -140,6 +140,10 @@ Partial Public Class Tenants
 
         PFD = P.GetPropertiesRentChargeTypesOwnersForProperties(RestURL, APIToken, PropertyIDs, True)
         PFDT = GetTenantsForProperties(RestURL, APIToken, PropertyIDs, BalanceThreshold, True)
+        If String.IsNullOrEmpty(PFDT.ReturnDataAsJSON) Then
+            'if we got no tenants then just return the empty datatable
+            Return RetTBLTenants
+        End If
         Ten = JsonConvert.DeserializeObject(Of List(Of Tenants))(PFDT.ReturnDataAsJSON)
 
         Dim L As New Leases
