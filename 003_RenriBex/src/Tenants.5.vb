@@ -249,7 +249,7 @@ Partial Public Class Tenants
             End If
 
             If BalanceThreshold > 0 Then
-                filterBy &= "Balance,ge," & BalanceThreshold.ToString & ";"
+                filterBy &= "Balance,ge," & BalanceThreshold.ToString(System.Globalization.CultureInfo.InvariantCulture) & ";"
             End If
 
             ' Each clause ends with ";", so only the last separator is removed. For example,
