@@ -157,7 +157,7 @@ Partial Public Class Tenants
         RMResponse = RMHelper.GetRentManagerData(RestURL, APIToken, RelativePath)
         PFResponse.ProcessRMAPIError(RMResponse, False)
 
-        Dim MoveInDate As Date
+        Dim MoveInDate As Date?
 
         Const _const_UnitID As String = "UnitID"
         Const _const_UnitName As String = "UnitName"
@@ -185,9 +185,8 @@ Partial Public Class Tenants
                 ' Rows without AccountsAccountID are skipped and never reach the table.
                 If Not IsNothing(jCharge("AccountsAccountID")) Then
                     Dim r As DataRow = dtTenants.NewRow
-                    ' This conversion is not guarded. A row with an account ID but a missing or
-                    ' null LeasesMoveInDate throws and ends the whole report.
-                    MoveInDate = CType(jCharge("LeasesMoveInDate"), Date)
+                    ' A missing or null LeasesMoveInDate leaves the row's move-in date DBNull.
+                    MoveInDate = CType(jCharge("LeasesMoveInDate"), Date?)
                     r(_const_UnitID) = jCharge("SubEntitiesSubEntityID")
                     r(_const_UnitName) = jCharge("SubEntitiesName")
                     r(_const_TenantID) = jCharge("AccountsAccountID")
@@ -195,7 +194,7 @@ Partial Public Class Tenants
                     ' ToShortDateString turns the date into a string in the current culture's
                     ' format, and the DateTime column parses it back. The time of day is dropped,
                     ' and the parse depends on the current culture.
-                    r(_const_MoveInDate) = MoveInDate.ToShortDateString
+                    If MoveInDate.HasValue Then r(_const_MoveInDate) = MoveInDate.Value.ToShortDateString
                     dtTenants.Rows.Add(r)
                 End If
             Next
@@ -226,17 +225,16 @@ Partial Public Class Tenants
             AsOfDate = Today
         End If
 
-        ' All report parameters, AsOfDate included, are sent only when PropID is not -1. With the
-        ' default PropID the report runs with no parameters, and the AsOfDate default goes unused.
+        ' AsOfDate is always sent, in the same fixed yyyy-MM-dd format used for the balance-due
+        ' report. PropertyIDs is added only when PropID is not -1.
+        RelativePath = RelativePath & "?parameters=AsOfDate," & AsOfDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
         If Not PropID = -1 Then
-            ' ToShortDateString follows the current culture, unlike the fixed yyyy-MM-dd used for
-            ' the balance-due report, and the value is not URL-encoded.
-            RelativePath = RelativePath & "?parameters=PropertyIDs," & PropID.ToString & ";AsOfDate," & AsOfDate.ToShortDateString
+            RelativePath = RelativePath & ";PropertyIDs," & PropID.ToString
         End If
         RMResponse = RMHelper.GetRentManagerData(RestURL, APIToken, RelativePath)
         PFResponse.ProcessRMAPIError(RMResponse, False)
 
-        Dim MoveInDate As Date
+        Dim MoveInDate As Date?
 
         Const _const_UnitID As String = "UnitID"
         Const _const_UnitName As String = "UnitName"
@@ -259,14 +257,14 @@ Partial Public Class Tenants
             For Each jCharge As Newtonsoft.Json.Linq.JToken In rJSONArray
                 If Not IsNothing(jCharge("AccountsAccountID")) Then
                     Dim r As DataRow = dtTenants.NewRow
-                    MoveInDate = CType(jCharge("LeasesMoveInDate"), Date)
+                    MoveInDate = CType(jCharge("LeasesMoveInDate"), Date?)
                     r(_const_UnitID) = jCharge("SubEntitiesSubEntityID")
                     r(_const_UnitName) = jCharge("SubEntitiesName")
                     r(_const_TenantID) = jCharge("AccountsAccountID")
                     r(_const_TenantName) = jCharge("AccountsName")
                     ' As above, the move-in date passes through a culture-formatted string and
                     ' loses its time of day.
-                    r(_const_MoveInDate) = MoveInDate.ToShortDateString
+                    If MoveInDate.HasValue Then r(_const_MoveInDate) = MoveInDate.Value.ToShortDateString
                     dtTenants.Rows.Add(r)
                 End If
             Next
@@ -312,14 +310,14 @@ Partial Public Class Tenants
         Dim RMResponse As RMAPIResponse
         Dim PFResponse As New PFDataResponse
         ' Parameters are name,value pairs, each ended by ";". AsOfDate uses a fixed yyyy-MM-dd
-        ' format, and the amount uses the current culture. ValuesToInclude must not be Nothing,
+        ' format, and the amount uses the invariant culture. ValuesToInclude must not be Nothing,
         ' since its Length is read. With "b" and an amount of zero the tail reads
         ' "ValuesToInclude,b;ValuesToIncludeAmount,0;".
         RelativePath = "/Reports/82/RunReport?GetOptions=ReturnJSONStream&parameters=" _
             & "AsOfDate," & AsOfDate.ToString("yyyy-MM-dd") & ";" _
             & "CustomerStatus," & CType(TenantStatus, Integer) & ";" _
             & If(ValuesToInclude.Length > 0, "ValuesToInclude," & ValuesToInclude & ";" _
-            & "ValuesToIncludeAmount," & ValuesToIncludeAmount.ToString & ";", String.Empty)
+            & "ValuesToIncludeAmount," & ValuesToIncludeAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ";", String.Empty)
         RMResponse = RMHelper.GetRentManagerData(RestURL, APIToken, RelativePath)
         PFResponse.ProcessRMAPIError(RMResponse, False)
         Return PFResponse
@@ -526,10 +524,9 @@ Partial Public Class Tenants
 
         Dim dtTenants As DataTable = New DataTable
 
-        ' ContactLastName is appended as given, without URL encoding. It must not contain
-        ' characters that carry meaning in the query string or filter syntax, such as &, #, comma
-        ' or semicolon.
-        RelativePath = "/Tenants?embeds=Leases.Unit,Property&filters=Contacts.LastName,ct," & ContactLastName
+        ' ContactLastName is URL-encoded before it is appended, so characters such as &, #, comma
+        ' or semicolon are sent as part of the search text.
+        RelativePath = "/Tenants?embeds=Leases.Unit,Property&filters=Contacts.LastName,ct," & Uri.EscapeDataString(If(ContactLastName, String.Empty))
         RMResponse = RMHelper.GetRentManagerData(RestURL, APIToken, RelativePath)
         PFResponse.ProcessRMAPIError(RMResponse, False)
 
