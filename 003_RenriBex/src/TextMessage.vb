@@ -151,7 +151,7 @@ Public Class TextMessage
         ' are joined with ";".
         Dim resource = "/OutgoingTexts?embeds=Tenant" +
                         "&filters=ParentType,eq,Tenant;SentDate,bt,(" + FromDate.ToString("yyyy-MM-dd") + "," + ToDate.ToString("yyyy-MM-dd") + ")"
-        resource = resource + "&fields=LocationID,NDTBroadcastBatchID,OutgoingTextID,ParentID,ParentType,SentDate,SentUserID,Tenant(FirstName,LastName)"
+        resource = resource + "&fields=LocationID,Message,NDTBroadcastBatchID,OutgoingTextID,ParentID,ParentType,PhoneNumber,SentDate,SentUserID,Tenant(FirstName,LastName)"
         Dim rmApiRsp = myRMAPI.GetRentManagerData(RestURL, APIToken, resource)
         pfRsp.ProcessRMAPIError(rmApiRsp, False)
         If pfRsp.ReturnCode = PFDataResponse.ReturnCodeType.Success And Not String.IsNullOrEmpty(rmApiRsp.ReturnData) Then
@@ -176,6 +176,8 @@ Public Class TextMessage
                 tempRow("PhoneNumber") = jToken("PhoneNumber")
                 tempRow("SentDate") = jToken("SentDate")
                 tempRow("SentUserID") = jToken("SentUserID")
+                tempRow("Tenant.FirstName") = jToken.SelectToken("Tenant.FirstName")
+                tempRow("Tenant.LastName") = jToken.SelectToken("Tenant.LastName")
                 tempTable.Rows.Add(tempRow)
             Next
         End If
@@ -209,7 +211,7 @@ Public Class TextMessage
                                 "&filters=ScheduledDate,bt,(" + FromDate.ToString("yyyy-MM-dd") + "," + ToDate.ToString("yyyy-MM-dd") + ")" +
                                 If(PublishedOnly = True, ";IsCancelled,eq,false", String.Empty) +
                                 "&fields=BroadcastType,IsCancelled,CreateUserID,MessageDescription,MessageName,NDTTextBroadcastBatchID,ScheduledDate," +
-                                ",ScriptingType,NDTBroadcastBatchDetails(NDTBroadcastBatchDetailID,NDTBroadcastBatchID,Name,PhoneNumber,ParentType,ParentID,MessageText)," +
+                                "ScriptingType,NDTBroadcastBatchDetails(NDTBroadcastBatchDetailID,NDTBroadcastBatchID,Name,PhoneNumber,ParentType,ParentID,MessageText)," +
                                 "CreateUser(UserID,Username,Lastname,Firstname)"
         Dim rmApiRsp = myRMAPIHelper.GetRentManagerData(RestURL, APIToken, resource)
         myPFDataRsp.ProcessRMAPIError(rmApiRsp, False)
