@@ -181,7 +181,7 @@ Public Class Units
             MostRecentMakeReady = MR.GetMostRecentMakeReadyForUnit(RestURL, APIToken, dr.Item("UnitID"), 3)
             ' Work order counts are filled only when exactly one make-ready row comes back with a
             ' MakeReadyPostID. Otherwise CompleteWO, TotalWO and CompletePercent stay DBNull.
-            If MostRecentMakeReady.Rows.Count = 1 And Not IsDBNull(MostRecentMakeReady(0).Item("MakeReadyPostID")) Then
+            If MostRecentMakeReady.Rows.Count = 1 AndAlso Not IsDBNull(MostRecentMakeReady(0).Item("MakeReadyPostID")) Then
                 ServiceCount = SDAL.GetMaintenanceOpenAndTotalServiceIssueCountForMakeReadyUnit(ConnectionString, MostRecentMakeReady(0).Item("MakeReadyPostID"), MaintenanceMakeReadyActionIDs, WhichMakeReadyActionIDsToUse)
 
                 If ServiceCount.Rows.Count = 1 Then
