@@ -329,6 +329,7 @@ Public Class Users
         ' BillRate starts at the Decimal default of 0.
         If ResponseObject.ReturnCode = 0 And Not String.IsNullOrEmpty(ResponseObject.ReturnDataAsJSON) Then
             ReturnDataArray = JArray.Parse(ResponseObject.ReturnDataAsJSON)
+            If ReturnDataArray.Count = 0 Then Return BillRate
             ' Only the first returned value is read. The filter on field ID and user ID is meant
             ' to match a single record.
             ReturnDataObject = ReturnDataArray(0)
@@ -355,6 +356,7 @@ Public Class Users
         ' The Decimal local is narrowed to Integer on return.
         If ResponseObject.ReturnCode = 0 And Not String.IsNullOrEmpty(ResponseObject.ReturnDataAsJSON) Then
             ReturnDataArray = JArray.Parse(ResponseObject.ReturnDataAsJSON)
+            If ReturnDataArray.Count = 0 Then Return VendorID
             ReturnDataObject = ReturnDataArray(0)
             strVendorID = ReturnDataObject("NumericValue")
             If IsNumeric(strVendorID) Then
