@@ -2,8 +2,8 @@ Imports System.Collections.Generic
 Imports Newtonsoft.Json
 
 ''' <summary>
-''' One stage of a violation. Its property names become the JSON keys sent by EditViolationStages,
-''' so renaming a property changes what the API receives.
+''' One stage of a violation. Its property names, or their JsonProperty names where given, become the JSON keys
+''' sent by EditViolationStages, so renaming a property changes what the API receives.
 ''' </summary>
 Public Class ViolationStage
 
@@ -80,7 +80,7 @@ Public Class ViolationStage
             Return _StateInitiatedDate
         End Get
     End Property
-    Public Property DateDate As Date
+    <JsonProperty("DueDate")> Public Property DateDate As Date
         Set(value As Date)
             _DateDate = value
         End Set
