@@ -347,8 +347,8 @@ Public Class History
         fullFilterString = fullFilterString.TrimEnd(";")
 
 
-        Dim FieldString As String = "EntityType,HistoryCategoryID,HistoryDate,HistoryEndDate,HistoryID,HistoryType,Note,ParentID," &
-            (If(Filter.IncludeCreateUserInfo, "CreateUser(UserID,Username,Firstname,Lastname,Name,IsActive),", String.Empty) &
+        Dim FieldString As String = ("EntityType,HistoryCategoryID,HistoryDate,HistoryEndDate,HistoryID,HistoryType,Note,ParentID," &
+            If(Filter.IncludeCreateUserInfo, "CreateUser(UserID,Username,Firstname,Lastname,Name,IsActive),", String.Empty) &
             If(Filter.IncludeHistoryCategoryInfo, "HistoryCategory(Name),", String.Empty)).TrimEnd(",")
 
         ' Embeds are requested only for the related objects whose fields are asked for in
@@ -414,8 +414,8 @@ Public Class History
         fullFilterString = fullFilterString.TrimEnd(";")
 
 
-        Dim FieldString As String = "EntityType,HistoryCategoryID,HistoryDate,HistoryEndDate,HistoryID,HistoryType,Note,ParentID,CreateUserID," &
-            (If(Filter.IncludeHistoryCategoryInfo, "HistoryCategory(Name),", String.Empty) &
+        Dim FieldString As String = ("EntityType,HistoryCategoryID,HistoryDate,HistoryEndDate,HistoryID,HistoryType,Note,ParentID,CreateUserID," &
+            If(Filter.IncludeHistoryCategoryInfo, "HistoryCategory(Name),", String.Empty) &
             If(Filter.IncludeTenantInfo, "Tenant(TenantID,PropertyID,FirstName,LastName,TenantDisplayID),", String.Empty) &
             If(Filter.IncludeCreateUserInfo, "CreateUser(UserID,Username,Lastname,Firstname,Name,IsActive,Email),", String.Empty) &
             If(Filter.IncludeServiceIssueInfo, "ServiceManagerIssue(ServiceManagerIssueID,Title,CategoryID,StatusID,PriorityID,IsClosed,VendorID,AssignedToUserID),", String.Empty)).TrimEnd(",")
