@@ -466,7 +466,7 @@ Partial Public Class Tenants
       End If
       ' A threshold of zero or below adds no balance filter at all.
       If BalanceThreshold > 0 Then
-        Filter += "Balance,ge," + BalanceThreshold.ToString + ";"
+        Filter += "Balance,ge," + BalanceThreshold.ToString(System.Globalization.CultureInfo.InvariantCulture) + ";"
       End If
       Filter = Filter.TrimEnd(CChar(";"))
     End If
