@@ -2,8 +2,8 @@ Imports System.Collections.Generic
 Imports Newtonsoft.Json
 
 ''' <summary>
-''' One stage of a violation. Its property names, or their JsonProperty names where given, become the JSON keys
-''' sent by EditViolationStages, so renaming a property changes what the API receives.
+''' One stage of a violation. Its property names become the JSON keys sent by EditViolationStages,
+''' so renaming a property changes what the API receives.
 ''' </summary>
 Public Class ViolationStage
 
@@ -15,7 +15,7 @@ Public Class ViolationStage
     Private _Amount As Decimal
     Private _StageDate As Date
     Private _StateInitiatedDate As Date
-    Private _DateDate As Date
+    Private _DueDate As Date
     Private _LetterTemplateID As Integer
     Private _ChargeTypeID As Integer
     Private _IsCurrentStage As Boolean
@@ -80,12 +80,12 @@ Public Class ViolationStage
             Return _StateInitiatedDate
         End Get
     End Property
-    <JsonProperty("DueDate")> Public Property DateDate As Date
+    Public Property DueDate As Date
         Set(value As Date)
-            _DateDate = value
+            _DueDate = value
         End Set
         Get
-            Return _DateDate
+            Return _DueDate
         End Get
     End Property
     Public Property LetterTemplateID As Integer
