@@ -213,13 +213,13 @@ Public Class UIHelper
 
 	Public Function PopulateComboBoxFromDatatableColumns(dt As DataTable, ByRef cbo As ComboBox) As Integer
 
-		Dim dtColunns As DataTable = CreateDataTableFromDatatableColumns(dt)
+		Dim dtColumns As DataTable = CreateDataTableFromDatatableColumns(dt)
 
-		cbo.DataSource = dtColunns
+		cbo.DataSource = dtColumns
 		cbo.DisplayMember = "ColumnName"
 		cbo.ValueMember = "ColumnID"
 
-		Return dtColunns.Rows.Count
+		Return dtColumns.Rows.Count
 
 	End Function
 

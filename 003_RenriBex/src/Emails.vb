@@ -38,8 +38,8 @@ Public Class Emails
         ' Serializing Me sends every public property, Signature included. Renaming a property
         ' changes the JSON field name the API receives.
         Dim PostData As String = Newtonsoft.Json.JsonConvert.SerializeObject(Me)
-        Dim EndPoit As String = "/Emails/SendEmail"
-        Dim rmResponse As RMAPIResponse = api.PostRentManagerData(RestURL, APIToken, EndPoit, PostData)
+        Dim EndPoint As String = "/Emails/SendEmail"
+        Dim rmResponse As RMAPIResponse = api.PostRentManagerData(RestURL, APIToken, EndPoint, PostData)
 
         response.ProcessRMAPIError(rmResponse)
 

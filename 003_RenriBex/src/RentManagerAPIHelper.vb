@@ -246,11 +246,11 @@ Public Class RentManagerAPIHelper
         ' With no response, ReturnData is empty and HttpStatus keeps its default value.
         If Not IsNothing(Response) Then
             If Response.Headers("x-total-results") IsNot Nothing Then
-                Dim xForwardedFor As String = Response.Headers("x-total-results")
+                Dim totalResults As String = Response.Headers("x-total-results")
                 Dim total As Int32
                 ' Pagination is read only when x-total-results parses as a positive number and
                 ' a link header is present. Otherwise the default LinkHeader is returned.
-                If Int32.TryParse(xForwardedFor, total) AndAlso total > 0 Then
+                If Int32.TryParse(totalResults, total) AndAlso total > 0 Then
                     Dim link As String = Response.Headers("link")
                     If Not String.IsNullOrEmpty(link) Then pagination = LinkHeader.LinksFromHeader(link, total)
                 End If
@@ -314,9 +314,9 @@ Public Class RentManagerAPIHelper
 
         If Not IsNothing(Response) Then
             If Response.Headers("x-total-results") IsNot Nothing Then
-                Dim xForwardedFor As String = Response.Headers("x-total-results")
+                Dim totalResults As String = Response.Headers("x-total-results")
                 Dim total As Int32
-                If Int32.TryParse(xForwardedFor, total) AndAlso total > 0 Then
+                If Int32.TryParse(totalResults, total) AndAlso total > 0 Then
                     Dim link As String = Response.Headers("link")
                     If Not String.IsNullOrEmpty(link) Then pagination = LinkHeader.LinksFromHeader(link, total)
                 End If
