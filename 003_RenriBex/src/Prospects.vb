@@ -517,10 +517,10 @@ Public Class Prospects
 		' the two lists must change together. TrimEnd removes the trailing comma left when the
 		' later flags are off.
 		Dim IncludeFields = ("ProspectID,ProspectDisplayID,CurrentProspectStageID,EntityType,Name,FirstName,LastName,PropertyID,ProspectLostReasonID,ProspectStatus,ExpectedLeaseStart,ExpectedLeaseEnd,ProspectColorID,LeasingAgentID,LeadSourceID,Comment," &
-						   (If(Filter.IncludeProspectStageHistory = True, "ProspectStageHistory(ProspectStageHistoryID,ProspectStageID,FromDate,ToDate,CreateDate),", String.Empty) &
+						   If(Filter.IncludeProspectStageHistory = True, "ProspectStageHistory(ProspectStageHistoryID,ProspectStageID,FromDate,ToDate,CreateDate),", String.Empty) &
 						   If(Filter.IncludePropertyInfo = True, "Property(PropertyID,Name,ShortName),", String.Empty) &
 						   If(Filter.IncludeAddresses = True, "Addresses(AddressID,AddressTypeID,Address,Street,City,State,PostalCode,IsPrimary),", String.Empty) &
-						   If(Filter.IncludeCurrentProspectStage = True, "CurrentProspectStage(ProspectStageID,Name,Description,IsActive,SortOrder)", String.Empty)).TrimEnd(",")).TrimEnd(",")
+						   If(Filter.IncludeCurrentProspectStage = True, "CurrentProspectStage(ProspectStageID,Name,Description,IsActive,SortOrder)", String.Empty)).TrimEnd(",")
 		Dim Embeds = (If(Filter.IncludeProspectStageHistory = True, "ProspectStageHistory,", String.Empty) &
 					 If(Filter.IncludePropertyInfo = True, "Property,", String.Empty) &
 					 If(Filter.IncludeAddresses = True, "Addresses,", String.Empty) &
