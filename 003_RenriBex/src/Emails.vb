@@ -104,8 +104,7 @@ Public Class Emails
     Public Function SendSMTPEmail() As Integer
         Dim SMTPClient As New System.Net.Mail.SmtpClient()
 
-        Dim mail As System.Net.Mail.MailMessage
-        mail = New System.Net.Mail.MailMessage()
+        Dim mail As System.Net.Mail.MailMessage = Nothing
 
         Try
         SMTPClient.UseDefaultCredentials = False
@@ -116,7 +115,6 @@ Public Class Emails
         SMTPClient.Port = 587
         SMTPClient.EnableSsl = True
 
-        mail.Dispose()
         mail = New System.Net.Mail.MailMessage With {
                 .From = New System.Net.Mail.MailAddress(Me.FromAddress),
                 .Subject = Me.Subject,
