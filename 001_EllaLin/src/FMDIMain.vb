@@ -316,12 +316,16 @@ Public Class FMDIMain
 
     ''' <summary>
     ''' The interval is 840000 ms, which is 14 minutes. The timer is enabled in the designer, so it
-    ''' starts with the form. Unlike the refresh button, the returned token is stored as is, without
-    ''' an empty check.
+    ''' starts with the form. As with the refresh button, an empty token, or a request that fails,
+    ''' leaves the existing token unchanged until the next tick.
     ''' </summary>
     Private Async Sub TmrMain_Tick(sender As System.Object, e As System.EventArgs) Handles TmrMain.Tick
 
-        EllaLinGlobal.PFSecurity.APIToken = Await EllaLinGlobal.PFSecurity.AuthenticateRentManagerUserAsync(EllaLinGlobal.PFSettings.RentManagerRestURL, EllaLinGlobal.PFSettings.RentManagerLocation, EllaLinGlobal.PFSecurity.CurrentUserName, EllaLinGlobal.PFSecurity.CurrentPassword)
+        Try
+            Dim strToken As String = Await EllaLinGlobal.PFSecurity.AuthenticateRentManagerUserAsync(EllaLinGlobal.PFSettings.RentManagerRestURL, EllaLinGlobal.PFSettings.RentManagerLocation, EllaLinGlobal.PFSecurity.CurrentUserName, EllaLinGlobal.PFSecurity.CurrentPassword)
+            If strToken <> "" Then EllaLinGlobal.PFSecurity.APIToken = strToken
+        Catch ex As Net.Http.HttpRequestException
+        End Try
 
     End Sub
 End Class

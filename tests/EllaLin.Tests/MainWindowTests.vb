@@ -9,6 +9,13 @@ Public Class MainWindowTests
         Return If(dt.Rows.Count = 1, dt(0)("LocationFriendlyName").ToString(), Nothing)
     End Function
 
+    Private Shared Sub PumpFor(seconds As Double)
+        Dim until = Date.Now.AddSeconds(seconds)
+        Do While Date.Now < until
+            Application.DoEvents()
+        Loop
+    End Sub
+
     <Fact>
     Public Sub TheTimerRefreshesTheToken()
         Using rm As New StandIn
@@ -22,6 +29,16 @@ Public Class MainWindowTests
             main.TmrMain.Stop()
             Assert.NotEqual(firstToken, EllaLinGlobal.PFSecurity.APIToken)
             Assert.Equal("Caldezo Main Office", LocationOf(EllaLinGlobal.PFSecurity.APIToken))
+
+            ' A refresh that is refused keeps the token in hand.
+            PumpFor(0.3)
+            Dim refreshedToken = EllaLinGlobal.PFSecurity.APIToken
+            rm.Rows("Users")(0)("IsActive") = False
+            main.TmrMain.Start()
+            PumpFor(1)
+            main.TmrMain.Stop()
+            PumpFor(0.3)
+            Assert.Equal(refreshedToken, EllaLinGlobal.PFSecurity.APIToken)
         End Using
     End Sub
 
