@@ -356,8 +356,10 @@ Public Class CYNORIAEnergiesPayment
         Me.Cursor = Cursors.WaitCursor
         If ChkOnlyShowAccountsWithBalance.Checked Then
             ' Keeps only rows with a numeric balance above zero. Balances of 0, -12.40 and 55.10
-            ' leave only the 55.10 row. Rebinding clears the current row selection.
-            DgvWEEnergiesData.DataSource = (From x In dtWEEnergies Where IsNumeric(x(CboWEEnergiesColumnBalance.Text)) AndAlso x(CboWEEnergiesColumnBalance.Text) > 0).CopyToDataTable()
+            ' leave only the 55.10 row; with no such row the grid is left empty. Rebinding clears
+            ' the current row selection.
+            Dim rowsWithBalance = (From x In dtWEEnergies Where IsNumeric(x(CboWEEnergiesColumnBalance.Text)) AndAlso x(CboWEEnergiesColumnBalance.Text) > 0).ToList()
+            DgvWEEnergiesData.DataSource = If(rowsWithBalance.Any(), rowsWithBalance.CopyToDataTable(), dtWEEnergies.Clone())
         Else
             DgvWEEnergiesData.DataSource = dtWEEnergies
         End If
@@ -384,13 +386,14 @@ Public Class CYNORIAEnergiesPayment
         Dim strBillDueDate As String = CboWEEnergiesColumnBillDueDate.Text
 
         For Each objColumn As DataGridViewColumn In DgvWEEnergiesData.Columns.Cast(Of DataGridViewColumn).ToList
-            ' Only unmapped columns are toggled, so the six mapped columns always stay visible.
-            If objColumn.Name <> strBalance And objColumn.Name <> strAccountNumber And objColumn.Name <> strPremiseID And objColumn.Name <> strProperty And objColumn.Name <> strUnit And objColumn.Name <> strBillDueDate Then
+            ' Only unmapped columns are toggled, so the six mapped columns and Paid always stay
+            ' visible.
+            If objColumn.Name <> strBalance And objColumn.Name <> strAccountNumber And objColumn.Name <> strPremiseID And objColumn.Name <> strProperty And objColumn.Name <> strUnit And objColumn.Name <> strBillDueDate And objColumn.Name <> "Paid" Then
                 objColumn.Visible = Not ChkHideAllOtherColumns.Checked
             End If
-            ' A Decimal column named Paid is inserted at the Balance column's index, pushing
+            ' A Decimal column named Paid is inserted once, at the Balance column's index, pushing
             ' Balance one place to the right.
-            If objColumn.Name = strBalance Then
+            If objColumn.Name = strBalance AndAlso Not DgvWEEnergiesData.Columns.Contains("Paid") Then
                 Dim colPaid As New DataGridViewTextBoxColumn With {
                     .Name = "Paid",
                     .ValueType = GetType(Decimal)

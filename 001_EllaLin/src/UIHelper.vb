@@ -265,7 +265,7 @@ Public Class UIHelper
 
 		Dim ws = New Banks()
 		Dim wsResponse As PFDataResponse(Of Banks) = ws.GetBanks(PFSettings.RentManagerRestURL, PFSecurity.APIToken, New Banks.GetBanksParms With {
-																 .IsActive = True})
+																 .IsActive = If(ActiveOnly, True, New Boolean?())})
 
 		Dim dh = New DataStructureHelper()
 		Dim dt As DataTable = dh.ListToDataTable(wsResponse.ValueListOrEmpty())

@@ -12,6 +12,7 @@ Public Class WEEnergiesPaymentTests
             Dim main = rm.LogIn()
             Dim form = StandIn.OpenTool(Of EllaLin.CYNORIAEnergiesPayment)(main, main.TsbWEEnergiesPayment)
             form.TxPaymentLookbackDays.Text = "30"
+            Assert.Equal(3, New EllaLin.UIHelper().PopulateBanksDropDown(New ComboBox, False))
             Assert.DoesNotContain("Old Roofing Co", form.cboVendor.Items.Cast(Of DataRowView).Select(Function(v) CStr(v("VendorName"))))
             form.cboVendor.SelectedValue = 1
             Using New Dialogs(WEEnergiesCompareTests.PickFile(csv))
@@ -29,6 +30,9 @@ Public Class WEEnergiesPaymentTests
             form.TxCCEmail.Text = "owner@caldezoproperties.example"
             form.ChkOnlyShowAccountsWithBalance.Checked = True
             form.ChkHideAllOtherColumns.Checked = True
+            form.ChkHideAllOtherColumns.Checked = False
+            form.ChkHideAllOtherColumns.Checked = True
+            Assert.Single(form.DgvWEEnergiesData.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Name = "Paid"))
             Assert.Equal("WE-1001 WE-2002 WE-9001", String.Join(" ", form.DgvWEEnergiesData.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("Account Number").Value)))
             Assert.Equal("Property,Unit,Premise ID,Account Number,Paid,Balance,Bill Due Date", String.Join(",",
                 form.DgvWEEnergiesData.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).Select(Function(c) c.Name)))
@@ -51,6 +55,17 @@ Public Class WEEnergiesPaymentTests
                 form.CbSelectImportFile.PerformClick()
             End Using
             Assert.Equal(5, form.DgvWEEnergiesData.Rows.Count)
+            File.Delete(csv)
+
+            ' A file with no positive balance leaves the filtered grid empty.
+            csv = WEEnergiesCompareTests.Csv("Property,Unit,Premise ID,Account Number,Balance,Bill Due Date,Rate", "PINE,2,4400302,WE-3002,-12.40,12/22/2026,R1")
+            Using New Dialogs(WEEnergiesCompareTests.PickFile(csv))
+                form.CbSelectImportFile.PerformClick()
+            End Using
+            form.CboWEEnergiesColumnBalance.Text = "Balance"
+            form.ChkOnlyShowAccountsWithBalance.Checked = False
+            form.ChkOnlyShowAccountsWithBalance.Checked = True
+            Assert.Equal(0, form.DgvWEEnergiesData.Rows.Count)
             File.Delete(csv)
         End Using
     End Sub
