@@ -52,11 +52,11 @@ Partial Public Class Tenants
 
       If CollapseInvoices Then
 
-        ' Only rows with an InvoiceID other than -1 are grouped. Each group becomes one row
-        ' whose Amount is the sum of the group, with an empty Comment and Description and a
-        ' RunningTotal of 0.
+        ' Only rows with an InvoiceID other than -1 are grouped, on the Key fields; ID and
+        ' CreateDate come from the group's first row. Each group becomes one row whose Amount is
+        ' the sum of the group, with an empty Comment and Description and a RunningTotal of 0.
         Dim TenantTransactionList = PFDataRsp.ValueList.Where(Function(w) w.InvoiceID <> -1) _
-                                                       .GroupBy(Function(g) New With {g.TransactionDate, g.AccountID, g.InvoiceID, g.Reference, g.PropertyID, g.UnitID, g.TransactionType, g.ID, g.CreateDate}) _
+                                                       .GroupBy(Function(g) New With {Key g.TransactionDate, Key g.AccountID, Key g.InvoiceID, Key g.Reference, Key g.PropertyID, Key g.UnitID, Key g.TransactionType, g.ID, g.CreateDate}) _
                                                        .Select(Function(s) New TenantRegisterModel With {.InvoiceID = s.Key.InvoiceID, .Reference = s.Key.Reference, .TransactionDate = s.Key.TransactionDate, .AccountID = s.Key.AccountID, .Comment = String.Empty, .Description = String.Empty, .PropertyID = s.Key.PropertyID, .UnitID = s.Key.UnitID, .ID = s.Key.ID, .CreateDate = s.Key.CreateDate, .RunningTotal = 0, .TransactionType = s.Key.TransactionType, .Amount = s.Sum(Function(t) t.Amount)}) _
                                                        .Union(PFDataRsp.ValueList.Where(Function(w) w.InvoiceID = -1)) _
                                                        .OrderBy(Function(ob) ob.TransactionDate) _
@@ -68,6 +68,8 @@ Partial Public Class Tenants
       Else
 
         TenantList = PFDataRsp.ValueList
+        ' A descending list is walked oldest first, so the balance runs forward in time.
+        If SortOrder = RentManagerAPIHelper.SortOrder.Descending Then TenantList.Reverse()
 
       End If
 
@@ -95,12 +97,12 @@ Partial Public Class Tenants
           DR("Payment") = Amount * -1
         End If
 
-        ' Balance adds the signed amount in the order rows are listed here. The running figure
-        ' therefore follows whatever order TenantList has at this point.
+        ' Balance adds the signed amount oldest first. In a descending order each row goes on
+        ' top, so the newest row comes first and carries the closing balance.
         Balance += Amount
 
         DR("Balance") = Balance
-        DTReturn.Rows.Add(DR)
+        If SortOrder = RentManagerAPIHelper.SortOrder.Descending Then DTReturn.Rows.InsertAt(DR, 0) Else DTReturn.Rows.Add(DR)
       Next
     End If
 
@@ -132,7 +134,7 @@ Partial Public Class Tenants
     ' The range runs from StartDate up to, but not including, the day after EndDate. Any note
     ' timed later on EndDate is still included; for example, an EndDate of the 10th filters on
     ' lt the 11th.
-    StrURLAddOn = "/Tenants/" & TenantID.ToString & "/History?embeds=CreateUser&orderingOptions=HistoryDate&fields=CreateUser.UserName,CreateUserID,HistoryDate,HistoryID,HistoryType,Note,ParentID&filters=HistoryDate,ge," & StartDate.ToString("yyyy-MM-dd") & ";HistoryDate,lt," & EndDate.AddDays(1).ToString("yyyy-MM-dd")
+    StrURLAddOn = "/Tenants/" & TenantID.ToString & "/History?embeds=CreateUser&orderingOptions=HistoryDate&fields=CreateUser.Username,CreateUserID,HistoryDate,HistoryID,HistoryType,Note,ParentID&filters=HistoryDate,ge," & StartDate.ToString("yyyy-MM-dd") & ";HistoryDate,lt," & EndDate.AddDays(1).ToString("yyyy-MM-dd")
     RMRsp = DA.GetRentManagerData(RestURL, APIToken, StrURLAddOn)
     Rsp.ProcessRMAPIError(RMRsp, False)
 
