@@ -107,10 +107,11 @@ Partial Public Class Tenants
             '   Will take only the charges that have an unallocated amount and then sum the amount
             Dim rentBalance As Decimal
             If Not IsNothing(filteredChargesJArray) And Not IsNothing(chargesJArray) Then
-                ' This matches the fetched charges against the property's rent charge types by
-                ' ChargeTypeID only.
+                ' This matches this tenant's fetched charges against the property's rent charge
+                ' types by ChargeTypeID.
                 Dim rentCharges = From rc In filteredChargesJArray Join
                                       ch In chargesJArray On rc("ChargeTypeID") Equals ch("ChargeTypeID")
+                                  Where CInt(ch("AccountID")) = CInt(jTenant("TenantID"))
 
                 ' Only positive remainders are summed, so an overallocated charge does not
                 ' reduce the total. For example, 500 with 200 allocated adds 300, while 100
