@@ -92,8 +92,8 @@ Public Class RMVoIPCallHistory
 
         'Get start time filters
         If Filter.FromStartTime <> Nothing Then
-            ' Sends the full value, time included, in the current culture's default format.
-            FromStartTimeFilter = String.Concat("StartTime", ",ge,", Filter.FromStartTime.ToString(), ";")
+            ' Sends the full value, time included, in the invariant culture's format.
+            FromStartTimeFilter = String.Concat("StartTime", ",ge,", Filter.FromStartTime.ToString(System.Globalization.CultureInfo.InvariantCulture), ";")
         End If
 
         ' The time of day on ToStartTime is dropped; only the next day's date is sent.
