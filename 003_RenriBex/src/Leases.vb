@@ -233,6 +233,7 @@ Public Class Leases
                 LeaseTable.Rows.Add(LeaseRow)
             Next
         End If
+        PFResponse.ReturnDataAsDataTable = LeaseTable
 
         Return PFResponse
 

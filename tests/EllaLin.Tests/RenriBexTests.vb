@@ -44,4 +44,11 @@ Public Class RenriBexTests
         Assert.Equal("https://h/Users?pagenumber=2", links.PrevLink)
         Assert.Equal(9, links.TotalRecords)
     End Sub
+    <Fact>
+    Public Sub ATenantsCurrentLeasesComeBackAsATable()
+        Using rm As New StandIn
+            Dim leases = New Leases().GetCurrentLeasesForTenant(rm.Server.BaseUrl, PartnerToken, 1).ReturnDataAsDataTable
+            Assert.Equal("1 MAPLE 101 - " & New Date(2021, 2, 1).ToShortDateString(), $"{leases.Rows.Cast(Of DataRow).Single()("LeaseID")} {leases(0)("LeaseFullName")}")
+        End Using
+    End Sub
 End Class
