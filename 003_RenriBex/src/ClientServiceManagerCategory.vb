@@ -120,29 +120,32 @@ Public Class ClientServiceManagerCategory
     End Function
 
     ''' <summary>
-    ''' Replaces all of a client's mappings: first a delete, then one insert per item. Nothing here
-    ''' wraps these steps in a transaction. If deserialization throws, or NewData is the JSON null
-    ''' (which deserializes to Nothing and makes the loop throw), the delete has already run and the
-    ''' client is left with no rows. An empty array "[]" clears the mappings and returns 0. The
-    ''' return value counts the inserts issued, not the rows affected.
+    ''' Replaces all of a client's mappings: first a delete, then one insert per item, in one
+    ''' transaction. NewData is read before the delete, so a parse that throws, or the JSON null
+    ''' (which deserializes to Nothing and makes the loop throw), leaves the client's rows as they
+    ''' were, as does an insert that fails. An empty array "[]" clears the mappings and returns 0.
+    ''' The return value counts the inserts issued, not the rows affected.
     ''' </summary>
     Private Function RefreshClientServiceManagerCategories(ConnectionString As String, BridgeParams As DbBridgeConnectionParams, ClientID As Integer, NewData As String) As Integer
         Dim SQL As String
         Dim dp As New DataProvider
-        'Delete existing ClientServiceManagerCategory records for the Client...
-        SQL = "delete from ClientServiceManagerCategory where ClientID = " & ClientID.ToString & " "
-        dp.ExecuteSQLStatement(ConnectionString, BridgeParams, SQL)
-        Dim ct As Integer
         'Deserialize the NewData string passed into this function, convert it into a list of ClientServiceManagerCategory objects
         Dim NewClientServiceManagerCategories = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of ClientServiceManagerCategory))(NewData)
-        For Each x As ClientServiceManagerCategory In NewClientServiceManagerCategories
-            'Create new ClientServiceManagerCategory records for the Client from the deserialized data in NewData
-            SQL = "insert into ClientServiceManagerCategory values (" _
-            & ClientID.ToString & "," & x.ServiceManagerCategoryID.ToString & ",'" & Replace(x.Name, "'", "''") & "'," & x.GLAccountID & "," & x.InventoryItemID & "," & x.ChargeTypeID & ") "
+        Using scope As New Transactions.TransactionScope
+            'Delete existing ClientServiceManagerCategory records for the Client...
+            SQL = "delete from ClientServiceManagerCategory where ClientID = " & ClientID.ToString & " "
             dp.ExecuteSQLStatement(ConnectionString, BridgeParams, SQL)
-            ct += 1
-        Next
-        Return ct
+            Dim ct As Integer
+            For Each x As ClientServiceManagerCategory In NewClientServiceManagerCategories
+                'Create new ClientServiceManagerCategory records for the Client from the deserialized data in NewData
+                SQL = "insert into ClientServiceManagerCategory values (" _
+                & ClientID.ToString & "," & x.ServiceManagerCategoryID.ToString & ",'" & Replace(x.Name, "'", "''") & "'," & x.GLAccountID & "," & x.InventoryItemID & "," & x.ChargeTypeID & ") "
+                dp.ExecuteSQLStatement(ConnectionString, BridgeParams, SQL)
+                ct += 1
+            Next
+            scope.Complete()
+            Return ct
+        End Using
     End Function
 
 #End Region
