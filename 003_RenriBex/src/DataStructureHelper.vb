@@ -31,10 +31,11 @@ Public Class DataStructureHelper
 
     ''' <summary>
     ''' One column per property name found in the JSON objects and one row per object; a nested
-    ''' object or array is kept as its JSON text.
+    ''' object or array is kept as its JSON text. Rows go into Table when one is given, whose
+    ''' columns take the values as their own types.
     ''' </summary>
-    Public Function LINQResultToDataTable(Query As IEnumerable(Of JToken)) As DataTable
-        Dim dt As New DataTable
+    Public Function LINQResultToDataTable(Query As IEnumerable(Of JToken), Optional Table As DataTable = Nothing) As DataTable
+        Dim dt As DataTable = If(Table, New DataTable)
         For Each jo As JObject In Query.OfType(Of JObject)()
             Dim row As DataRow = dt.NewRow
             For Each jp As JProperty In jo.Properties()

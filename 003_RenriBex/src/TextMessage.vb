@@ -216,10 +216,11 @@ Public Class TextMessage
         Dim rmApiRsp = myRMAPIHelper.GetRentManagerData(RestURL, APIToken, resource)
         myPFDataRsp.ProcessRMAPIError(rmApiRsp, False)
 
-        ' The column layout is built only when ReturnDatatable is True. Otherwise the method only
-        ' records the call's outcome in myPFDataRsp.
+        ' The column layout is built only when ReturnDatatable is True, and returned as
+        ' ReturnDataAsDataTable. Otherwise the method only records the call's outcome in myPFDataRsp.
         If ReturnDatatable Then
             Dim dtOutputDataTable As New DataTable
+            myPFDataRsp.ReturnDataAsDataTable = dtOutputDataTable
             dtOutputDataTable.Columns.Add("BroadcastType", Type.GetType("System.String"))
             dtOutputDataTable.Columns.Add("IsCancelled", Type.GetType("System.Boolean"))
             dtOutputDataTable.Columns.Add("CreateUserID", Type.GetType("System.Int32"))
@@ -241,12 +242,14 @@ Public Class TextMessage
             dtOutputDataTable.Columns.Add("Lastname", Type.GetType("System.String"))
             dtOutputDataTable.Columns.Add("Firstname", Type.GetType("System.String"))
 
-            ' Each array element is one batch object with its embedded details and creator.
+            ' Each array element is one batch object with its embedded details and creator. Each
+            ' detail becomes one row, holding the batch's own fields, the detail's and the creator's.
             If myPFDataRsp.ReturnCode = PFDataResponse.ReturnCodeType.Success And Not String.IsNullOrEmpty(rmApiRsp.ReturnData) Then
                 Dim jArray As JArray = JArray.Parse(rmApiRsp.ReturnData)
-                Dim myJToken As IEnumerable(Of JToken) = From bc In jArray Select bc
+                Dim myJToken As IEnumerable(Of JToken) = From bc In jArray From detail In bc("NDTBroadcastBatchDetails")
+                                                         Select New JObject(bc.Children(Of JProperty).Where(Function(p) TypeOf p.Value Is JValue), detail.Children(), bc("CreateUser").Children())
                 Dim dth As New DataStructureHelper
-                dth.LINQResultToDataTable(myJToken)
+                dth.LINQResultToDataTable(myJToken, dtOutputDataTable)
             End If
         End If
         Return myPFDataRsp
