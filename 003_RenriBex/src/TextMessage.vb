@@ -146,11 +146,12 @@ Public Class TextMessage
         tempTable.Columns.Add("SentUserID", Type.GetType("System.Int32"))
         tempTable.Columns.Add("Tenant.FirstName", Type.GetType("System.String"))
         tempTable.Columns.Add("Tenant.LastName", Type.GetType("System.String"))
-        ' The ParentType,eq,Tenant filter makes every ParentID in the reply a tenant ID, which
-        ' GetDistinctTenantIDsFromOutgoingTexts depends on. Filters inside one filters parameter
-        ' are joined with ";".
+        ' With no ParentType given, the ParentType,eq,Tenant filter makes every ParentID in the
+        ' reply a tenant ID, which GetDistinctTenantIDsFromOutgoingTexts depends on. A ParentID
+        ' other than -1 narrows to that parent. Filters inside one filters parameter are joined
+        ' with ";".
         Dim resource = "/OutgoingTexts?embeds=Tenant" +
-                        "&filters=ParentType,eq,Tenant;SentDate,bt,(" + FromDate.ToString("yyyy-MM-dd") + "," + ToDate.ToString("yyyy-MM-dd") + ")"
+                        "&filters=ParentType,eq," + If(ParentType = "", "Tenant", ParentType) + If(ParentID <> -1, ";ParentID,eq," + ParentID.ToString, "") + ";SentDate,bt,(" + FromDate.ToString("yyyy-MM-dd") + "," + ToDate.ToString("yyyy-MM-dd") + ")"
         resource = resource + "&fields=LocationID,Message,NDTBroadcastBatchID,OutgoingTextID,ParentID,ParentType,PhoneNumber,SentDate,SentUserID,Tenant(FirstName,LastName)"
         Dim rmApiRsp = myRMAPI.GetRentManagerData(RestURL, APIToken, resource)
         pfRsp.ProcessRMAPIError(rmApiRsp, False)
