@@ -109,7 +109,8 @@ Public Class Emails
         Try
         SMTPClient.UseDefaultCredentials = False
 
-        SMTPClient.Credentials = New System.Net.NetworkCredential("sales@example.com", "YOUR_SMTP_PASSWORD")
+        ' The mail account comes from the program's SMTPUserName and SMTPPassword app settings.
+        SMTPClient.Credentials = New System.Net.NetworkCredential(System.Configuration.ConfigurationManager.AppSettings("SMTPUserName"), System.Configuration.ConfigurationManager.AppSettings("SMTPPassword"))
         SMTPClient.Host = "smtp.mailhost.example"
         SMTPClient.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
         SMTPClient.Port = 587
