@@ -44,6 +44,7 @@ Public Class RenriBexTests
         Assert.Equal("https://h/Users?pagenumber=2", links.PrevLink)
         Assert.Equal(9, links.TotalRecords)
     End Sub
+
     <Fact>
     Public Sub ATenantsCurrentLeasesComeBackAsATable()
         Using rm As New StandIn
